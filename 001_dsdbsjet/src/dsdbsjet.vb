@@ -336,9 +336,10 @@ Module dsdbsjet
                     End Using
 
                     ' Dir returns the file's name as it is stored on disk, and Rename then gives
-                    ' it the spelling passed in FilNam.
+                    ' it the spelling passed in FilNam (where the two differ: Mono's Rename
+                    ' refuses to rename a file onto itself).
                     Dim tmp As String = Path.GetDirectoryName(FilNam) & "\" & Dir(FilNam, FileAttribute.Normal)
-                    Rename(tmp, FilNam)
+                    If Dir(FilNam, FileAttribute.Normal) <> Path.GetFileName(FilNam) Then Rename(tmp, FilNam)
 
             End Select
 
