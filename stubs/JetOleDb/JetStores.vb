@@ -86,18 +86,18 @@ Namespace Global.System.Data.OleDb
             If Not Changed.Contains(t) Then Changed.Add(t)
         End Sub
 
-        Public Overridable Sub Flush()
+        Public Sub Flush()
+            If Changed.Count = 0 Then Return
             For Each t As DataTable In Changed
                 Save(t)
             Next
             Changed.Clear()
+            Commit()
         End Sub
 
-        Protected ReadOnly Property HasChanges As Boolean
-            Get
-                Return Changed.Count > 0
-            End Get
-        End Property
+        ''' <summary>Writes a store that is one file, once its changed tables are saved.</summary>
+        Protected Overridable Sub Commit()
+        End Sub
 
         ''' <summary>A table whose column types are guessed from the values: Integer where every
         ''' value is one, Double where every value is a number, else String.</summary>
@@ -352,9 +352,7 @@ Namespace Global.System.Data.OleDb
             Next
         End Sub
 
-        Public Overrides Sub Flush()
-            If Not HasChanges Then Return
-            MyBase.Flush()
+        Protected Overrides Sub Commit()
             Using s As Stream = File.Create(Source)
                 Book.Write(s)
             End Using
@@ -381,9 +379,7 @@ Namespace Global.System.Data.OleDb
         Protected Overrides Sub Save(ByVal table As DataTable)
         End Sub
 
-        Public Overrides Sub Flush()
-            If Not HasChanges Then Return
-            MyBase.Flush()
+        Protected Overrides Sub Commit()
             Tables.WriteXml(Source, XmlWriteMode.WriteSchema)
         End Sub
     End Class
