@@ -218,6 +218,7 @@ Public Class update
 
         If LicStr.Length > 0 Then
 
+            IsInit = True
             DoEvents()
 
             GetFileIndex()
@@ -494,7 +495,7 @@ Public Class update
             End If
         End If
 
-        If NewSiz > 0 Then
+        If RetVal AndAlso (NewSiz > 0) Then
             If FileLen(TmpFil) <> NewSiz Then
                 RetVal = False
             End If
@@ -540,6 +541,32 @@ Public Class update
             Else
                 SrcFol = SrcLoc.Text
             End If
+        End If
+    End Sub
+
+    Private Sub GetFileIndex()
+        Dim ColVal As List(Of String)
+        Dim CurRec As FileRecord
+        Dim SrcPth As String
+        Dim TarFil As String = Path.GetTempPath & "update.dat"
+
+        FilLst.Clear()
+        If Download(SrcFol & "update.dat", TarFil, 0, Nothing) AndAlso File.Exists(TarFil) Then
+            Dim PrcStr As String = IO.File.ReadAllText(TarFil).Replace(Chr(10), "")
+            File.Delete(TarFil)
+            For Each CurStr In PrcStr.Split(Chr(13))
+                ColVal = New List(Of String)(CurStr.Split(","))
+                If ColVal.Count > FilSiz Then
+                    CurRec.SrcKey = ColVal(FilNam)
+                    CurRec.SrcNam = CurRec.SrcKey.Substring(CurRec.SrcKey.LastIndexOf(")") + 1).Replace(".gz", "")
+                    CurRec.SrcDat = CDate(ColVal(FilDat) & " " & ColVal(FilTim))
+                    CurRec.SrcSiz = CInt(ColVal(FilSiz))
+                    SrcPth = CurRec.SrcKey.Replace("(", "").Replace(")", "\").Replace(".gz", "")
+                    CurRec.TarPth = AppFol & SrcPth.Substring(0, SrcPth.Length - CurRec.SrcNam.Length)
+                    CurRec.TarFil = CurRec.TarPth & CurRec.SrcNam
+                    FilLst.Add(CurRec)
+                End If
+            Next
         End If
     End Sub
 
@@ -629,6 +656,7 @@ Public Class update
             DoEvents()
 
             For CurInd As Integer = 0 To (WrkGrd.RowCount - 1)
+                If Not PrcAct Then Exit For
                 If WrkGrd(0, CurInd).Value = True Then
                     LstIdx = CInt(WrkGrd.Rows(CurInd).Tag)
                     FirRec = FilLst(LstIdx)
