@@ -97,25 +97,25 @@ Public Class UpdateTests
         Dim web As New HttpListener
         web.Prefixes.Add($"http://*:{port}/")
         web.Start()
-        Dim loopTask = Threading.Tasks.Task.Run(Sub()
-                                                    Do While web.IsListening
-                                                        Dim c As HttpListenerContext
-                                                        Try
-                                                            c = web.GetContext()
-                                                        Catch
-                                                            Exit Do
-                                                        End Try
-                                                        Threading.Thread.Sleep(delay)
-                                                        Dim fil As String = Path.Combine(Src, Uri.UnescapeDataString(c.Request.Url.Segments.Last))
-                                                        If File.Exists(fil) Then
-                                                            Dim b As Byte() = File.ReadAllBytes(fil)
-                                                            c.Response.OutputStream.Write(b, 0, b.Length)
-                                                        Else
-                                                            c.Response.StatusCode = 404
-                                                        End If
-                                                        c.Response.Close()
-                                                    Loop
-                                                End Sub)
+        Threading.Tasks.Task.Run(Sub()
+                                    Do While web.IsListening
+                                        Dim c As HttpListenerContext
+                                        Try
+                                            c = web.GetContext()
+                                        Catch
+                                            Exit Do
+                                        End Try
+                                        Threading.Thread.Sleep(delay)
+                                        Dim fil As String = Path.Combine(Src, Uri.UnescapeDataString(c.Request.Url.Segments.Last))
+                                        If File.Exists(fil) Then
+                                            Dim b As Byte() = File.ReadAllBytes(fil)
+                                            c.Response.OutputStream.Write(b, 0, b.Length)
+                                        Else
+                                            c.Response.StatusCode = 404
+                                        End If
+                                        c.Response.Close()
+                                    Loop
+                                End Sub)
         WebRequest.DefaultWebProxy = New WebProxy($"http://127.0.0.1:{port}/")
         Registry.SetValue(RegKey, "UpdLoc", $"http://127.0.0.1:{port}/")
         Return web

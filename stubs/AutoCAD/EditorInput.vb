@@ -843,7 +843,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If options.Keywords.Default <> "" Then Return result(PromptStatus.Keyword, Nothing, options.Keywords.Default)
                     Return result(PromptStatus.None, Nothing, "")
                 End If
-                Dim v As T
+                Dim v As T = Nothing
                 If parse(a, v) Then
                     Dim d As Double = Convert.ToDouble(v)
                     If Not options.AllowZero AndAlso d = 0 Then
