@@ -1,15 +1,10 @@
-' Drives the updater's forms as a user would: each dialog it opens is read (title and texts) and answered.
-Public Module Harness
+' Drives a program's forms as a user would: each dialog it opens is read (title and texts) and answered.
+' The updater's tests and the plug-in's tests share this file; each holds its own Main.
+Partial Public Module Harness
     Public Seen As New List(Of String)
     Public Answer As Func(Of Form, Boolean)
 
     Private WithEvents Tick As Timer
-
-    ' mono update.Tests.exe: starts update.exe as its own start does, answering each dialog with Cancel.
-    Public Sub Main()
-        Watch()
-        GetType(Global.update.update).Assembly.EntryPoint.Invoke(Nothing, {New String() {}})
-    End Sub
 
     Public Sub Watch()
         Seen.Clear()

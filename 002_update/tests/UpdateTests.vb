@@ -241,3 +241,11 @@ Public Class UpdateTests
         Assert.Contains(Harness.Seen, Function(s) s.EndsWith("No Source Files Found OK"))
     End Sub
 End Class
+
+Partial Public Module Harness
+    ' mono update.Tests.exe: starts update.exe as its own start does, answering each dialog with Cancel.
+    Public Sub Main()
+        Watch()
+        GetType(Global.update.update).Assembly.EntryPoint.Invoke(Nothing, {New String() {}})
+    End Sub
+End Module

@@ -283,7 +283,7 @@ Public Module AnnCmdUtils
 
                     ' Process each word.
                     For Each SingleWord In WordStream
-                        CheckAdd(WordList, SingleWord)
+                        GenStrings.CheckAdd(WordList, SingleWord)
                     Next
 
                 End If
@@ -637,7 +637,7 @@ Public Module AnnCmdUtils
         Dim TextList As New Dictionary(Of Integer, String)
         ' A line that starts and ends with an asterisk is always taken as a handle marker, never
         ' as text. Lines before the first marker are ignored because CurrentHandle is still 0.
-        For Each Text In TextStream
+        For Each Text As String In TextStream
 
             ' See if this is a handle.
             If Text.StartsWith("*") AndAlso Text.EndsWith("*") Then
@@ -1452,7 +1452,7 @@ Public Module AnnCmdUtils
                 ActionMtext.UpgradeOpen()
 
                 ' Check for embedded font.
-                Dim Stat = Extract(ActionMtext.Contents, "\f", ";")
+                Dim Stat = GenStrings.Extract(ActionMtext.Contents, "\f", ";")
                 ' Extract is given the MText font-code bounds \f and ;, as in "\fName|b1|i0;". The
                 ' first piece is the font name, and b1 or i1 mark bold and italic. For example, a
                 ' bold "Times New Roman" gives the style name TimesNewRomanBold.
@@ -1945,7 +1945,7 @@ Public Module AnnCmdUtils
                         ' Check all the attributes.
                         For Each RefId As ObjectId In Blk.AttributeCollection
                             Dim AttRef As AttributeReference = RefId.GetObject(OpenMode.ForRead)
-                            CheckAdd(TagList, AttRef.Tag)
+                            GenStrings.CheckAdd(TagList, AttRef.Tag)
                             ' Every attribute is kept with its tag so the tag choice below can
                             ' filter all blocks at once.
                             AttributeList.Add(New KeyValuePair(Of String, ObjectId)(AttRef.Tag, RefId))

@@ -2378,7 +2378,7 @@ Public Class AppCommands
     <CommandMethod("ImgExtRec")>
     Public Sub ImgExtRec()
         If VersionValid() Then
-            Extract()
+            ImgCmdUtils.Extract()
         End If
     End Sub
 
@@ -3349,7 +3349,7 @@ Public Class AppCommands
     <CommandMethod("ObjModFlt", CommandFlags.UsePickSet)>
     Public Shared Sub ObjModFlt()
         If VersionValid() Then
-            Flatten()
+            ObjCmdUtils.Flatten()
         End If
     End Sub
 
@@ -3630,7 +3630,7 @@ Public Class AppCommands
     <CommandMethod("PthSegAdj")>
     Public Shared Sub PthSegAdj()
         If VersionValid() Then
-            Segment()
+            PathCmdUtils.Segment()
         End If
     End Sub
 
@@ -3948,7 +3948,7 @@ Public Class AppCommands
     <CommandMethod("SurMesSta")>
     Public Shared Sub SurMesSta()
         If VersionValid() Then
-            Statistics()
+            MesCmdUtils.Statistics()
         End If
     End Sub
 

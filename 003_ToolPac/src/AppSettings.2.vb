@@ -11,6 +11,93 @@ Partial Public Class AppSettings
 
     ' Form Controls
 
+    Private Sub Accept_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Accept.Click
+
+        ' Commit Pending Edits
+        HovEdt_Validated(HovEdt, EventArgs.Empty)
+        CmdGrd.EndEdit()
+        VarGrd.EndEdit()
+
+        ' Save Settings, under the keys MainForm_Load reads
+        Dim GenSet As New Dictionary(Of String, Object) From {
+            {"DwgLsp", DwgLsp.Checked}, {"LodQks", LodQks.Checked}, {"HtmBrd", HtmBrd.Checked}, {"HtmFnt", HtmFnt.Text},
+            {"HtmImg", CDbl(HtmImg.Value)}, {"HtmPad", HtmPad.Text}, {"HtmSiz", HtmSiz.Text}, {"IntDat", IntDat.Checked},
+            {"CsvChr", CsvChr.Text}, {"FltMth", If(FltDro.Checked, 2, If(FltRec.Checked, 3, 1))},
+            {"LnkLok", LnkLok.Checked}, {"LnkRel", LnkRel.Checked}, {"LnkUpd", LnkUpd.Checked},
+            {"BlkPmt", BlockPrompt.Checked}, {"BlkXsc", BlkHor.Text}, {"BlkYsc", BlkVer.Text}, {"BlkZsc", BlkElv.Text}, {"BlkRot", BlkRot.Text},
+            {"LeaGrp", LeaGrp.Checked}, {"LeaAli", LeaHor.Checked}, {"LeaBub", LeaBub.Text}, {"LeaArr", LeaArr.Text},
+            {"LeaPrx", LeaPrx.Text}, {"LeaPry", LeaPry.Text}, {"DisSuf", DisSuf.Text}, {"WipImg", WipImg.Text},
+            {"IsoMth", If(LayOff.Checked, 2, 1)}, {"ReaCmdLay", CmdTog.Checked},
+            {"ReaAutSnk", ReaAutSnk.Checked}, {"ReaAutSol", ReaAutSol.Checked}, {"ReaAutImg", ReaAutImg.Checked}, {"ReaAutHat", ReaAutHat.Checked},
+            {"ReaBlkDuo", ReaBlkDuo.Checked}, {"ReaBlkDus", ReaBlkDus.Checked}, {"ReaLayOut", ReaLayOut.Checked}, {"ReaLayBeg", ReaLayBeg.Checked},
+            {"ReaLayEnd", ReaLayEnd.Checked}, {"ReaLogMod", ReaLogMod.Checked}, {"ReaUpdMtx", ReaUpdMtx.Checked}, {"ReaSavPur", ReaSavPur.Checked},
+            {"ReaZomExt", ReaZomExt.Checked}, {"ReaSavDwg", ReaSavDwg.Checked}, {"ReaSavCnt", ReaSavCnt.Text}, {"LodVar", LodVar.Checked}}
+        For Each KeyVal As KeyValuePair(Of String, Object) In GenSet
+            GenRegistry.RegPutValue("ToolPac", "AppGenSet", KeyVal.Key, KeyVal.Value)
+        Next
+        AppDefault.LayLitObj = LayLit.Checked
+
+        ' Save Hover Settings
+        GenRegistry.RegPutValue("ToolPac", "Hover", "HovIni", HovIni.Checked)
+        GenRegistry.RegPutValue("ToolPac", "Hover", "UseNes", HovNes.Checked)
+        AppSupport.HovNes = HovNes.Checked
+        Dim HovStr() As String = HovAll()
+        For Idx As Integer = 0 To HovKey.Length - 1
+            GenRegistry.RegPutValue("ToolPac", "Hover", HovKey(Idx), HovStr(Idx))
+        Next
+
+        ' Save Command Layers and, if edited, Variables
+        GrdSave(CmdGrd, My.Application.Info.DirectoryPath & "\Data\CmdLayer.dat")
+        If VarChg Then GrdSave(VarGrd, VarFil)
+
+        ' Close Form
+        DialogResult = DialogResult.OK
+
+    End Sub
+    Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel.Click
+
+        ' Close without Saving
+        Me.Close()
+
+    End Sub
+    Private Sub CmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAdd.Click
+
+        ' Add Row
+        GenDataGrid.RowAdd(CmdGrd)
+
+    End Sub
+    Private Sub CmdClr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdClr.Click
+
+        ' Clear Rows
+        CmdGrd.Rows.Clear()
+
+    End Sub
+    Private Sub CmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdDel.Click
+
+        ' Delete Row
+        GenDataGrid.RowDelete(CmdGrd)
+
+    End Sub
+    Private Sub CmdTog_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdTog.CheckedChanged
+
+        ' Command Layers are edited only when switched on
+        CmdGrd.Enabled = CmdTog.Checked
+        CmdBar.Enabled = CmdTog.Checked
+
+    End Sub
+    ''' <summary>
+    ''' Writes the grid rows that have a name as "name¦value" lines, in the encoding MainForm_Load and
+    ''' AppStartup read.
+    ''' </summary>
+    Private Shared Sub GrdSave(ByVal Grd As DataGridView, ByVal Fil As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(Fil))
+        Using objWriter As New StreamWriter(Fil, False, Encoding.GetEncoding(1252))
+            For Each Row As DataGridViewRow In Grd.Rows
+                Dim Nam As String = CStr(Row.Cells(0).Value)
+                If Not Row.IsNewRow AndAlso Not String.IsNullOrEmpty(Nam) Then objWriter.WriteLine(Nam & "¦" & CStr(Row.Cells(1).Value))
+            Next
+        End Using
+    End Sub
     Private Sub HovEdt_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles HovEdt.Validated
 
         ' Set Selected Property
@@ -50,13 +137,59 @@ Partial Public Class AppSettings
         End Select
 
     End Sub
-    Private Sub MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    ''' <summary>
+    ''' The hover strings in HovLst order, their registry names, and the fields each object fills in
+    ''' besides ObjType, Color and Layer (see AppStartup.HovCallBack).
+    ''' </summary>
+    Private Shared ReadOnly HovKey() As String = {"FacStr", "ArcStr", "CirStr", "ImgStr", "InsStr", "LinStr", "MtxStr", "PntStr", "LwpStr", "Pl2Str", "Pl3Str", "So3Str", "SplStr", "TblStr", "TxtStr"}
+    Private Shared ReadOnly HovTok() As String = {
+        "MinElv MaxElv",
+        "CenterX CenterY CenterZ StartX StartY StartZ EndX EndY EndZ StartAngle EndAngle Radius Diameter TotalAngle Length",
+        "CenterX CenterY CenterZ Radius Diameter",
+        "Brightness Clipped Contrast Fade ScaleX ScaleY Transparent ActiveFile ColorDepth FileType Pixels SourceFile",
+        "Name InsertX InsertY InsertZ Rotation XScale YScale ZScale AttrColl",
+        "StartX StartY StartZ EndX EndY EndZ Length2D Length3D",
+        "Text Attach Position Height Width",
+        "NodeX NodeY NodeZ",
+        "Area Closed Elevation HasBulges HasWidth IsPlanar Length2D NumVertices PlineGen Thickness Width",
+        "Area Closed Elevation Length2D IsPlanar Thickness",
+        "Area Closed IsPlanar Length2D MinElv MaxElv",
+        "Area Centroid MomentsOfIntertia PrincipalMoments ProductsOfIntertia RadiiOfGyration Volume",
+        "Area Closed HasFitData IsPeriodic IsPlanar IsRational Length2D MinElv MaxElv NumControlPts NumFitPts",
+        "Rows Cols",
+        "Text Position Height"}
+    Private Shared Function HovAll() As String()
+        Return {AppSupport.HovFac, AppSupport.HovArc, AppSupport.HovCir, AppSupport.HovImg, AppSupport.HovIns, AppSupport.HovLin, AppSupport.HovMtx, AppSupport.HovPnt,
+                AppSupport.HovLwp, AppSupport.HovPl2, AppSupport.HovPl3, AppSupport.HovSo3, AppSupport.HovSpl, AppSupport.HovTbl, AppSupport.HovTxt}
+    End Function
+    Private Sub HovLst_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HovLst.SelectedIndexChanged
+
+        ' Show Selected Hover String and its Fields
+        Dim Idx As Integer = HovLst.SelectedIndex
+        If Idx < 0 Then Exit Sub
+        HovEdt.Text = HovAll()(Idx)
+        HovFld.Items.Clear()
+        For Each Fld As String In ("ObjType Color Layer " & HovTok(Idx)).Split(" "c)
+            HovFld.Items.Add("<" & Fld & ">")
+        Next
+
+    End Sub
+    Private Sub HovPst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HovPst.Click
+
+        ' Paste Field at Caret
+        If HovFld.SelectedIndex < 0 Then Exit Sub
+        HovEdt.SelectedText = HovFld.Text
+        HovEdt_Validated(HovEdt, EventArgs.Empty)
+        HovEdt.Focus()
+
+    End Sub
+    Private Sub MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         ' Reset Settings String
         AppSupport.FrmOpt = ""
 
     End Sub
-    Private Sub MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ' Set Dark Theme
         If SupExtEditor.DarkTheme(SupExtEditor.ActEdt) Then GenForms.SetDark(Me, AppSupport.AppUseBlu)

@@ -43,7 +43,7 @@ Public Class AppStartup
     Public Sub Initialize() Implements Autodesk.AutoCAD.Runtime.IExtensionApplication.Initialize
         ' Add default listener
         defaultListener = New System.Diagnostics.DefaultTraceListener()
-        Trace.Listeners.Add(defaultListener)
+        Diagnostics.Trace.Listeners.Add(defaultListener)
         defaultListener.WriteLine("DS: TP Initialize A")
 
         DocCol = Application.DocumentManager                                     'Denote document manager to track activity

@@ -74,7 +74,7 @@ Public Class DwgPropsEdit
             If GenStrings.IsInvalid(AppStr) Then
                 If FilDat.PrvBmp IsNot Nothing Then
                     ' The clone gives the picture box its own bitmap, separate from FilDat.
-                    FilImg.Image = CType(FilDat.PrvBmp.Clone, Image)
+                    FilImg.Image = CType(FilDat.PrvBmp.Clone, Drawing.Image)
                 Else
                     FilImg.Image = Nothing
                 End If

@@ -215,8 +215,8 @@ Public Module ImgCmdUtils
             Dim BlkTbl As BlockTable = SupExtDatabase.ActDbs().BlockTableId.GetObject(OpenMode.ForWrite)
             Dim ImgRef As RasterImage = ImgOid.GetObject(OpenMode.ForRead)
             Dim ImgDef As RasterImageDef = ImgRef.ImageDefId.GetObject(OpenMode.ForRead)
-            Dim MinPix As Point3d = SupExtRasterRef.PixelCoord(ImgRef, New Point3d(WndExt.MinPoint.X, WndExt.MaxPoint.Y, 0))
-            Dim MaxPix As Point3d = SupExtRasterRef.PixelCoord(ImgRef, New Point3d(WndExt.MaxPoint.X, WndExt.MinPoint.Y, 0))
+            Dim MinPix As Point = SupExtRasterRef.PixelCoord(ImgRef, New Point3d(WndExt.MinPoint.X, WndExt.MaxPoint.Y, 0))
+            Dim MaxPix As Point = SupExtRasterRef.PixelCoord(ImgRef, New Point3d(WndExt.MaxPoint.X, WndExt.MinPoint.Y, 0))
 
             ' Save window extents to temp file
             Dim TmpFil As String = Path.GetTempPath() & "\tempfile.png"

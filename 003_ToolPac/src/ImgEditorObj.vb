@@ -60,7 +60,7 @@ Public Class ImgEditorObj : Implements IDisposable
                     ' Polylines are sent to DrawVectors here. The Polyline branch of DrawObject is
                     ' reached only for objects produced by exploding.
                     Case "Ellipse", "Face", "Polyline"
-                        Dim VecPnts As List(Of Point3d) = Points(DrwObj, New PointParms(-1))
+                        Dim VecPnts As List(Of Point3d) = SupExtEntity.Points(DrwObj, New PointParms(-1))
                         DrawVectors(VecPnts)
                     Case Else
                         ' Anything else is exploded and its parts drawn. Objects that cannot be
@@ -158,7 +158,7 @@ Public Class ImgEditorObj : Implements IDisposable
                         Dim TmpLst As List(Of Point3d) = CurrWindow(ActEdt)
                         Dim TLfPnt As Point = PixelCoord(_ImgRef, TmpLst.Item(1))
                         Dim BRiPnt As Point = PixelCoord(_ImgRef, TmpLst.Item(3))
-                        Dim RmtBmp As Bitmap = Image.FromFile(BmpPth)
+                        Dim RmtBmp As Bitmap = Drawing.Image.FromFile(BmpPth)
                         ' The drawing's background colour becomes transparent so only the image
                         ' content lands on the bitmap.
                         RmtBmp.MakeTransparent(BackColor(ActEdt))
@@ -280,7 +280,7 @@ Public Class ImgEditorObj : Implements IDisposable
         _ImgRef = RefOid.GetObject(OpenMode.ForRead)
         _ImgDef = _ImgRef.ImageDefId.GetObject(OpenMode.ForRead)
         If ValFilTyp.Contains(IO.Path.GetExtension(_ImgDef.SourceFileName.ToUpper())) Then
-            Dim SrcBmp As Bitmap = Image.FromFile(_ImgDef.SourceFileName)
+            Dim SrcBmp As Bitmap = Drawing.Image.FromFile(_ImgDef.SourceFileName)
             ' Copying into a new Bitmap gives a 32bpp ARGB image, so Graphics.FromImage also works
             ' for indexed sources such as GIF. Disposing SrcBmp then releases the lock that
             ' Image.FromFile holds on the source file.

@@ -72,7 +72,7 @@ Partial Public Module MesCmdUtils
                         Dim pMesh As New SubDMesh
                         pMesh.SetDatabaseDefaults()
                         ' Smoothing level 0 keeps the triangles exactly as given.
-                        pMesh.SetSubDMesh(ToCollection(pLst), pFaceList, 0)
+                        pMesh.SetSubDMesh(SupExtPoint3d.ToCollection(pLst), pFaceList, 0)
                         pBtr.AppendEntity(pMesh)
                         pTrn.AddNewlyCreatedDBObject(pMesh, True)
 

@@ -707,10 +707,10 @@ Public Module MtxCmdUtils
                         ' The united region can split into several closed outlines, for example
                         ' when the buffer is smaller than the gap between lines. Each outline gets
                         ' its own wipeout.
-                        Dim RegColln As DBObjectCollection = ToPolylines(Regions(0))
+                        Dim RegColln As DBObjectCollection = SupExtRegion.ToPolylines(Regions(0))
                         For Each LineCln As Polyline In RegColln
                             Dim WipHndl As ObjectId = ObjectId.Null
-                            Dim ClnptColl As Point2dCollection = To2D(ToCollection(Points(LineCln, New PointParms)))
+                            Dim ClnptColl As Point2dCollection = To2D(SupExtPoint3d.ToCollection(SupExtCurve.Points(LineCln, New PointParms)))
                             Using Wipeout As Wipeout = New Wipeout
                                 Wipeout.SetDatabaseDefaults()
                                 ' The wipeout takes its properties from the note, for example its

@@ -105,7 +105,7 @@ Public Class ObjAcqProps
                                             TrgArf.ColorIndex = SrcArf.ColorIndex
                                         End If
                                         If AttPos.Checked Then
-                                            Using ToMtext(SrcArf)
+                                            Using SupExtAttributeRef.ToMtext(SrcArf)
                                                 ' d must be taken from the target's current points,
                                                 ' before they are overwritten below.
                                                 Dim d As Double = Distance(TrgArf.Position, TrgArf.AlignmentPoint, False) * 0.5

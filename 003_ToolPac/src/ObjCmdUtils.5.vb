@@ -361,7 +361,7 @@ Partial Public Module ObjCmdUtils
 
                         If (IsFlat(Points, 2)) Then
 
-                            Flatten(Points, RoundTo(Points(0).Z, 2))
+                            SupExtMesh.Flatten(Points, RoundTo(Points(0).Z, 2))
                             ' Bulges is filled only in the Polyline2d branch; for other sources it
                             ' is empty.
                             Dim NewPline As Polyline = SupExtBlockRec.AddLwPolyline(CurBtr, Points, Bulges)
@@ -376,7 +376,7 @@ Partial Public Module ObjCmdUtils
 
                             ' A flat result becomes a lightweight polyline and is not counted in
                             ' ObjCnt2; only this branch counts.
-                            Dim Pline3d As New Polyline3d(Poly3dType.SimplePoly, ToCollection(Points), IsClosed)
+                            Dim Pline3d As New Polyline3d(Poly3dType.SimplePoly, SupExtPoint3d.ToCollection(Points), IsClosed)
                             ' Copies all common entity properties; the lightweight branch copies
                             ' only the layer.
                             Pline3d.SetPropertiesFrom(ObjEnt)

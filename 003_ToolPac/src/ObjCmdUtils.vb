@@ -431,7 +431,7 @@ Partial Public Module ObjCmdUtils
                             sortedParams.Sort()
 
                             Dim splitPoints As New Point3dCollection()
-                            For Each val In sortedParams
+                            For Each val As Double In sortedParams
                                 splitPoints.Add(intersectPoints(val))
                             Next
 

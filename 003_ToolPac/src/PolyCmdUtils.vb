@@ -1,7 +1,7 @@
 Imports Autodesk.AutoCAD.ApplicationServices.Core
 Imports Autodesk.AutoCAD.Colors
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.DatabaseServices.OpenMode     ' Read/Write Database Objects
+Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.EditorInput                   ' PromptResult Objects
 Imports Autodesk.AutoCAD.Geometry
 

@@ -67,6 +67,9 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                 Return _acad.MenuGroups
             End Get
         End Property
+
+        ' The stand-in's text screen is its console, always shown; the flag is kept as set.
+        Public Shared Property DisplayTextScreen As Boolean = True
     End Class
 
     ' The host's system variables: application-wide ones, per-drawing ones kept in each document, and ones read from the drawing itself.
@@ -74,16 +77,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Private Shared ReadOnly AppVars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"ACADVER", "24.1s"}, {"PRODUCT", "CAD host stand-in"}, {"PROGRAM", "host"}, {"PLATFORM", Environment.OSVersion.VersionString},
             {"LOGINNAME", Environment.UserName}, {"CMDECHO", 1S}, {"OSMODE", 4133S}, {"PICKFIRST", 1S}, {"FILEDIA", 1S}, {"CMDDIA", 1S},
-            {"EXPERT", 0S}, {"HIGHLIGHT", 1S}, {"LAYOUTREGENCTL", 2S}, {"SORTENTS", 127S}}
+            {"EXPERT", 0S}, {"HIGHLIGHT", 1S}, {"LAYOUTREGENCTL", 2S}, {"SORTENTS", 127S}, {"COLORTHEME", 1S}}
         Private Shared ReadOnly ReadOnlyNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
-            "ACADVER", "PRODUCT", "PROGRAM", "PLATFORM", "LOGINNAME", "DWGNAME", "DWGPREFIX", "DWGTITLED", "CMDACTIVE"}
+            "ACADVER", "PRODUCT", "PROGRAM", "PLATFORM", "LOGINNAME", "DWGNAME", "DWGPREFIX", "DWGTITLED", "CMDACTIVE", "CMDNAMES"}
+        ' Variables worked out on each read (see GetValue), listed for the enumerator.
+        Private Shared ReadOnly Computed As String() = {"DWGNAME", "DWGPREFIX", "DWGTITLED", "CMDACTIVE", "CMDNAMES", "CLAYER", "CELTYPE", "DIMTAD", "CTAB", "TILEMODE"}
 
         Friend Shared Function NewDrawingVars() As Dictionary(Of String, Object)
             Return New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                 {"LUNITS", 2S}, {"LUPREC", 4S}, {"AUNITS", 0S}, {"AUPREC", 0S}, {"ANGBASE", 0.0},
                 {"ANGDIR", 0S}, {"DIMSCALE", 1.0}, {"TEXTSIZE", 2.5}, {"TEXTSTYLE", "Standard"}, {"FILLETRAD", 0.0}, {"VIEWTWIST", 0.0},
                 {"ORTHOMODE", 0S}, {"SNAPMODE", 0S}, {"GRIDMODE", 0S}, {"GRIDUNIT", New Point2d(10, 10)}, {"DRAWORDERCTL", 3S},
-                {"CECOLOR", "BYLAYER"}, {"LASTPOINT", Point3d.Origin}}
+                {"CECOLOR", "BYLAYER"}, {"LASTPOINT", Point3d.Origin}, {"INSUNITS", 4S}}
         End Function
 
         Private Shared Function InvalidInput(name As String) As System.Exception
@@ -100,6 +105,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                     Return If(String.IsNullOrEmpty(dir), "", dir & IO.Path.DirectorySeparatorChar)
                 Case "DWGTITLED" : Return If(doc.IsTitled, 1S, 0S)
                 Case "CMDACTIVE" : Return If(HostStandIn.ActiveCommandOf(doc) Is Nothing, 0S, 1S)
+                Case "CMDNAMES" : Return If(HostStandIn.ActiveCommandOf(doc), "").ToUpperInvariant()
                 Case "CLAYER" : Return RecordName(doc.Database, doc.Database.Clayer)
                 Case "CELTYPE" : Return RecordName(doc.Database, doc.Database.Celtype)
                 Case "DIMTAD" : Return CShort(doc.Database.Dimtad)
@@ -109,6 +115,13 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Dim value As Object = Nothing
             If doc.Vars.TryGetValue(key, value) OrElse AppVars.TryGetValue(key, value) Then Return value
             Throw InvalidInput(key)
+        End Function
+
+        ' Every variable name (application, drawing and computed ones) with its read-only flag, in name order.
+        Friend Shared Function All() As List(Of Runtime.Variable)
+            Dim doc = Core.Application.DocumentManager.MdiActiveDocument
+            Return AppVars.Keys.Concat(doc.Vars.Keys).Concat(Computed).Distinct(StringComparer.OrdinalIgnoreCase).
+                OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).Select(Function(n) New Runtime.Variable(n, ReadOnlyNames.Contains(n))).ToList()
         End Function
 
         Friend Shared Sub SetValue(name As String, value As Object)
@@ -204,6 +217,37 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                 Return id
             End Using
         End Function
+    End Class
+
+    ' Walks the host's system variables: MoveNext, then Current.
+    Public NotInheritable Class SystemVariableEnumerator
+        Implements IEnumerator(Of Runtime.Variable)
+        Private ReadOnly _items As List(Of Runtime.Variable) = SystemVariables.All()
+        Private _index As Integer = -1
+
+        Public ReadOnly Property Current As Runtime.Variable Implements IEnumerator(Of Runtime.Variable).Current
+            Get
+                Return If(_index >= 0 AndAlso _index < _items.Count, _items(_index), Nothing)
+            End Get
+        End Property
+
+        Private ReadOnly Property CurrentObject As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            If _index < _items.Count Then _index += 1
+            Return _index < _items.Count
+        End Function
+
+        Public Sub Reset() Implements IEnumerator.Reset
+            _index = -1
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class CommandEventArgs
@@ -309,6 +353,13 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
         End Property
 
+        ' True when the drawing was opened from (or saved to) a file, False for a new unnamed one.
+        Public ReadOnly Property IsNamedDrawing As Boolean
+            Get
+                Return IsTitled
+            End Get
+        End Property
+
         Public ReadOnly Property TransactionManager As TransactionManager
             Get
                 Return _db.TransactionManager
@@ -365,12 +416,21 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
         End Property
 
-        Public ReadOnly Property MdiActiveDocument As Document
+        Public Property MdiActiveDocument As Document
             Get
                 If _active Is Nothing Then NewDrawing()
                 Return _active
             End Get
+            Set(value As Document)
+                If value Is Nothing OrElse Not _docs.Contains(value) Then Throw New ArgumentException("The document is not open.")
+                Activate(value)
+            End Set
         End Property
+
+        ' Opens a drawing file as a new document, which becomes the active one (the stand-in keeps no read-only flag).
+        Public Function Open(fileName As String, Optional forReadOnly As Boolean = False) As Document
+            Return OpenDrawing(fileName)
+        End Function
 
         Friend ReadOnly Property HasActive As Boolean
             Get

@@ -64,6 +64,7 @@ Namespace Autodesk.AutoCAD.EditorInput
     Public Enum PromptStatus
         None = 5000
         OK = 5100
+        [Error] = -5001
         Cancel = -5002
         Keyword = -5005
     End Enum
@@ -519,6 +520,8 @@ Namespace Autodesk.AutoCAD.EditorInput
                 Case 8 : actual = ent.Layer
                 Case 62 : actual = ent.ColorIndex
                 Case 67 : actual = If(ent.OwnerId = msId, 0, 1)
+                Case 1001 ' entities holding xdata of a matching application
+                    Return ent._xdata IsNot Nothing AndAlso ent._xdata.Any(Function(x) x.TypeCode = 1001 AndAlso WildMatch(CStr(x.Value), CStr(tv.Value)))
             End Select
             If actual Is Nothing Then Return False
             If TypeOf actual Is String Then
@@ -651,6 +654,41 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Sub DrawVector(from As Point3d, [to] As Point3d, color As Integer, drawHighlighted As Boolean)
+        End Sub
+
+        ' The view of the drawing window is the drawing's "*Active" viewport.
+        Private Function ActiveViewport() As ViewportTableRecord
+            Return TryCast(Db.TableOf(Of ViewportTableRecord)().Lookup("*Active"), ViewportTableRecord)
+        End Function
+
+        Public Function GetCurrentView() As ViewTableRecord
+            Dim vp = ActiveViewport()
+            Dim v As New ViewTableRecord()
+            If vp IsNot Nothing Then v.CenterPoint = vp.CenterPoint : v.Height = vp.Height : v.Width = vp.Width
+            Return v
+        End Function
+
+        Public Sub SetCurrentView(value As ViewTableRecord)
+            Dim vp = ActiveViewport()
+            If value Is Nothing OrElse vp Is Nothing OrElse value.Height <= 0 OrElse value.Width <= 0 Then Throw New Runtime.Exception(CType(5, Runtime.ErrorStatus), "eInvalidInput")
+            vp.CenterPoint = value.CenterPoint : vp.Height = value.Height : vp.Width = value.Width
+        End Sub
+
+        ' Runs a command at once, inside the current one: the first value names it, the rest answer its prompts
+        ' (text as typed, "" for Enter, points as x,y,z, numbers, entities by handle); an unknown command is refused.
+        Public Sub Command(ParamArray parameter() As Object)
+            If parameter Is Nothing OrElse parameter.Length = 0 Then Return
+            Dim inv = Globalization.CultureInfo.InvariantCulture
+            Dim texts = parameter.Select(Function(p)
+                                             If TypeOf p Is Point3d Then
+                                                 Dim q = CType(p, Point3d)
+                                                 Return q.X.ToString(inv) & "," & q.Y.ToString(inv) & "," & q.Z.ToString(inv)
+                                             End If
+                                             If TypeOf p Is Point2d Then Return CType(p, Point2d).X.ToString(inv) & "," & CType(p, Point2d).Y.ToString(inv)
+                                             If TypeOf p Is ObjectId Then Return CType(p, ObjectId).Handle.Value.ToString("X")
+                                             Return Convert.ToString(p, inv)
+                                         End Function).ToArray()
+            If Not HostStandIn.Run(texts(0), texts.Skip(1).ToArray()) Then Throw New Runtime.Exception(CType(5, Runtime.ErrorStatus), "eInvalidInput: " & texts(0))
         End Sub
 
 #Region "Reading answers"

@@ -213,7 +213,7 @@ Namespace Autodesk.AutoCAD.Geometry
             End Get
         End Property
 
-        Friend Shared ReadOnly Property XAxis As Vector3d
+        Public Shared ReadOnly Property XAxis As Vector3d
             Get
                 Return New Vector3d(1, 0, 0)
             End Get
@@ -237,13 +237,13 @@ Namespace Autodesk.AutoCAD.Geometry
             End Get
         End Property
 
-        Friend ReadOnly Property Z As Double
+        Public ReadOnly Property Z As Double
             Get
                 Return _z
             End Get
         End Property
 
-        Friend ReadOnly Property Length As Double
+        Public ReadOnly Property Length As Double
             Get
                 Return Math.Sqrt(_x * _x + _y * _y + _z * _z)
             End Get
@@ -275,17 +275,17 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(-_x, -_y, -_z)
         End Function
 
-        Friend Function GetNormal() As Vector3d
+        Public Function GetNormal() As Vector3d
             Dim l As Double = Length
             If l < Eps Then Return Me
             Return DivideBy(l)
         End Function
 
-        Friend Function DotProduct(v As Vector3d) As Double
+        Public Function DotProduct(v As Vector3d) As Double
             Return _x * v.X + _y * v.Y + _z * v.Z
         End Function
 
-        Friend Function CrossProduct(v As Vector3d) As Vector3d
+        Public Function CrossProduct(v As Vector3d) As Vector3d
             Return New Vector3d(_y * v.Z - _z * v.Y, _z * v.X - _x * v.Z, _x * v.Y - _y * v.X)
         End Function
 
@@ -762,25 +762,25 @@ Namespace Autodesk.AutoCAD.Geometry
             End Get
         End Property
 
-        Friend ReadOnly Property Normal As Vector3d
+        Public ReadOnly Property Normal As Vector3d
             Get
                 Return _n
             End Get
         End Property
 
-        Friend ReadOnly Property ReferenceVector As Vector3d
+        Public ReadOnly Property ReferenceVector As Vector3d
             Get
                 Return _ref
             End Get
         End Property
 
-        Friend ReadOnly Property StartAngle As Double
+        Public ReadOnly Property StartAngle As Double
             Get
                 Return _sa
             End Get
         End Property
 
-        Friend ReadOnly Property EndAngle As Double
+        Public ReadOnly Property EndAngle As Double
             Get
                 Return _ea
             End Get
@@ -791,13 +791,13 @@ Namespace Autodesk.AutoCAD.Geometry
             Return _c.Add(_ref.MultiplyBy(_r * Math.Cos(a))).Add(y.MultiplyBy(_r * Math.Sin(a)))
         End Function
 
-        Friend ReadOnly Property StartPoint As Point3d
+        Public ReadOnly Property StartPoint As Point3d
             Get
                 Return PointAtAngle(_sa)
             End Get
         End Property
 
-        Friend ReadOnly Property EndPoint As Point3d
+        Public ReadOnly Property EndPoint As Point3d
             Get
                 Return PointAtAngle(_ea)
             End Get

@@ -9,6 +9,10 @@ Namespace Autodesk.AutoCAD.GraphicsInterface
             _face = typeFace : _bold = bold : _italic = italic
         End Sub
 
+        Public Sub New(fontTypeface As String, bold As Boolean, italic As Boolean, characterSet As Integer, pitchAndFamily As Integer)
+            Me.New(fontTypeface, bold, italic)
+        End Sub
+
         Public ReadOnly Property TypeFace As String
             Get
                 Return If(_face, "")

@@ -51,6 +51,12 @@ Namespace Autodesk.AutoCAD.Runtime
         Sub Terminate()
     End Interface
 
+    ' Type codes of lisp values in a ResultBuffer.
+    Public Enum LispDataType
+        Text = 5005
+        ObjectId = 5006
+    End Enum
+
     Public Enum ErrorStatus
         OK = 0
     End Enum
@@ -67,6 +73,17 @@ Namespace Autodesk.AutoCAD.Runtime
         WasErased = 86
         FileNotFound = 201
     End Enum
+
+    ' One system variable of the host, as SystemVariableEnumerator gives it.
+    Public NotInheritable Class Variable
+        Friend Sub New(name As String, isReadOnly As Boolean)
+            Me.Name = name
+            Me.IsReadOnly = isReadOnly
+        End Sub
+
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property IsReadOnly As Boolean
+    End Class
 
     Public Class Exception
         Inherits System.Exception

@@ -151,7 +151,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _vMode As TextVerticalMode = TextVerticalMode.TextBase
         Friend _styleId As ObjectId
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
 
         Public Property TextString As String
@@ -640,8 +640,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _textAttachment As AttachmentPoint = AttachmentPoint.MiddleLeft
         Friend _textStyleId As ObjectId
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        ' The leader line: from the arrow head at point to the content (the text location or the block position).
+        Public Function AddLeaderLine(point As Point3d) As Integer
+            _vertices = New List(Of Point3d) From {point, If(_contentType = ContentType.BlockContent, _blockPosition, _textLocation)}
+            Return 0
+        End Function
 
         Public Property ContentType As ContentType
             Get

@@ -158,7 +158,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return _ref._attributes.Where(Function(id) Not id.IsErased).ToList()
         End Function
 
-        Friend Function AppendAttribute(att As AttributeReference) As ObjectId
+        Public Function AppendAttribute(att As AttributeReference) As ObjectId
             If _ref._db Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eNoDatabase")
             Geo.Touch(_ref)
             Dim id = _ref._db.AddObject(att, _ref.ObjectId)
@@ -244,7 +244,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
 
         ' From the block's coordinates to the world.
-        Friend ReadOnly Property BlockTransform As Matrix3d
+        Public ReadOnly Property BlockTransform As Matrix3d
             Get
                 Dim ox = Geo.OcsX(_normal), oy = Geo.OcsY(_normal)
                 Dim c = Math.Cos(_rotation), s = Math.Sin(_rotation)
@@ -395,7 +395,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _isMText As Boolean
         Friend _mtextWidth As Double
 
-        Friend Sub New()
+        Public Sub New()
+        End Sub
+
+        ' Takes the definition's tag, text and look, placed by the insert's transform.
+        Public Sub SetAttributeFromBlock(attdef As AttributeDefinition, blockTransform As Matrix3d)
+            SetPropertiesFrom(attdef)
+            Dim seen As New Dictionary(Of Object, Object)(RefComparer.Instance)
+            For Each f In DbStore.KeptFields(GetType(DBText)).Where(Function(x) x.DeclaringType Is GetType(DBText))
+                f.SetValue(Me, DbStore.CopyValue(f.GetValue(attdef), seen))
+            Next
+            _tag = attdef._tag
+            TransformBy(blockTransform)
         End Sub
 
         Public Property Tag As String
@@ -509,6 +520,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Function SetAt(searchKey As String, newValue As DBObject) As ObjectId
             If _db Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eNoDatabase")
             Geo.Touch(Me)
+            ' The key "*" names an anonymous entry "*A<n>" with the first free number.
+            If searchKey = "*" Then searchKey = "*A" & Enumerable.Range(1, Entries.Count + 1).First(Function(n) Lookup("*A" & n).IsNull)
             Dim old = Lookup(searchKey)
             If Not old.IsNull AndAlso old.Target IsNot newValue Then
                 Dim o = old.Target

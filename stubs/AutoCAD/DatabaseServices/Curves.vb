@@ -607,7 +607,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _endAngle As Double
         Friend _thickness As Double
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
 
         Public Property Center As Point3d
@@ -920,6 +920,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _weights.AddRange(weights.Items)
         End Sub
 
+        ' A spline fitted through the points (order = degree + 1; the stand-in keeps them as its fit and control points).
+        Public Sub New(fitPoints As Point3dCollection, order As Integer, fitTolerance As Double)
+            _degree = Math.Max(1, order - 1)
+            _fit.AddRange(fitPoints.Items)
+            _control.AddRange(fitPoints.Items)
+        End Sub
+
         Public ReadOnly Property HasFitData As Boolean
             Get
                 Return _fit.Count > 0
@@ -1173,6 +1180,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
         End Sub
 
+        Public Sub New(position As Point3d)
+            _position = position
+        End Sub
+
         Public Property Position As Point3d
             Get
                 Return _position
@@ -1259,6 +1270,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function GetBulgeAt(index As Integer) As Double
             Return V(index).Bulge
+        End Function
+
+        Public Function GetStartWidthAt(index As Integer) As Double
+            Return V(index).StartWidth
+        End Function
+
+        Public Function GetEndWidthAt(index As Integer) As Double
+            Return V(index).EndWidth
         End Function
 
         Public Sub SetBulgeAt(index As Integer, bulge As Double)
@@ -1577,6 +1596,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend MustOverride Function PositionOf(v As Entity) As Point3d
 
+        ' Adds a vertex at the end: to the database when the polyline is in one, else pending.
+        Friend Function AddVertex(v As Entity) As ObjectId
+            If _db Is Nothing Then _pending.Add(v) : Return ObjectId.Null
+            Geo.Touch(Me)
+            _vertexIds.Add(_db.AddObject(v, ObjectId))
+            Return v.ObjectId
+        End Function
+
         Friend Overrides Sub OnAddedToDatabase()
             For Each v In _pending
                 _db.AddObject(v, ObjectId)
@@ -1645,8 +1672,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _thickness As Double
         Friend _polyType As Poly2dType
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        Public Function AppendVertex(vertexToAppend As Vertex2d) As ObjectId
+            Return AddVertex(vertexToAppend)
+        End Function
 
         Public Property Normal As Vector3d
             Get
@@ -1732,6 +1763,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _pending.Add(New PolylineVertex3d() With {._position = p})
             Next
         End Sub
+
+        Public Function AppendVertex(vertexToAppend As PolylineVertex3d) As ObjectId
+            Return AddVertex(vertexToAppend)
+        End Function
 
         Friend Overrides Function PositionOf(v As Entity) As Point3d
             Return DirectCast(v, PolylineVertex3d)._position

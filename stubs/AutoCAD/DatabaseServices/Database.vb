@@ -1044,7 +1044,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Friend ReadOnly Property TopTransaction As Transaction
+        Public ReadOnly Property TopTransaction As Transaction
             Get
                 Return If(Stack.Count = 0, Nothing, Stack(Stack.Count - 1))
             End Get

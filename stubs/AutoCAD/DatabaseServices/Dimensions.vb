@@ -17,9 +17,28 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _sd1, _sd2, _se1, _se2, _tih, _toh As Boolean
         Friend _tad As Integer
         Friend _styleId As ObjectId
+        Friend _dimBlockId As ObjectId
 
         Friend Sub New()
         End Sub
+
+        ' The dimension's block of graphics "*D<handle>": here only its text, as an MText, made on first use.
+        Public ReadOnly Property DimBlockId As ObjectId
+            Get
+                Dim blk As BlockTableRecord = TryCast(_dimBlockId.Target, BlockTableRecord)
+                If _db IsNot Nothing AndAlso (blk Is Nothing OrElse blk._erased OrElse blk._name <> "*D" & _handle.ToString("X")) Then
+                    blk = New BlockTableRecord() With {.Name = "*D" & _handle.ToString("X")}
+                    _db.TableOf(Of BlockTableRecord)().Add(blk)
+                    Dim m As New MText() With {._contents = DisplayText, ._location = _textPosition, ._textHeight = _textHeight, ._normal = _normal, ._attachment = AttachmentPoint.MiddleCenter}
+                    m._direction = New Vector3d(Math.Cos(_textRotation), Math.Sin(_textRotation), 0)
+                    m.SetPropertiesFrom(Me)
+                    blk.AppendEntity(m)
+                    Geo.Touch(Me)
+                    _dimBlockId = blk.ObjectId
+                End If
+                Return _dimBlockId
+            End Get
+        End Property
 
         ' The measured value (a length, or an angle in radians).
         Friend MustOverride ReadOnly Property Measurement As Double
@@ -184,6 +203,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _x1, _x2, _dimLine As Point3d
 
         Friend Sub New()
+        End Sub
+
+        Public Sub New(xLine1Point As Point3d, xLine2Point As Point3d, dimLinePoint As Point3d, dimText As String, dimStyle As ObjectId)
+            _x1 = xLine1Point : _x2 = xLine2Point : _dimLine = dimLinePoint : _text = If(dimText, "") : _styleId = dimStyle
         End Sub
 
         Public Property XLine1Point As Point3d
@@ -614,6 +637,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _usingXAxis As Boolean = True
 
         Friend Sub New()
+        End Sub
+
+        Public Sub New(useXAxis As Boolean, definingPoint As Point3d, leaderEndPoint As Point3d, dimText As String, dimStyle As ObjectId)
+            _usingXAxis = useXAxis : _defining = definingPoint : _leaderEnd = leaderEndPoint : _text = If(dimText, "") : _styleId = dimStyle
         End Sub
 
         Public Property Origin As Point3d

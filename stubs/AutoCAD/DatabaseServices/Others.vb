@@ -51,6 +51,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         TextCell = 1
     End Enum
 
+    Public Enum HatchPatternType
+        PreDefined = 1
+    End Enum
+
+    Public Enum HatchLoopTypes
+        Outermost = 16
+    End Enum
+
     Public Enum MlineJustification
         Top = 0
         Zero = 1
@@ -116,6 +124,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _selectable As Boolean = True
 
         Friend Sub New()
+        End Sub
+
+        Public Sub New(grpdesc As String, selectable As Boolean)
+            _description = If(grpdesc, "") : _selectable = selectable
+        End Sub
+
+        ' Adds the entities not already in the group.
+        Public Sub Append(ids As ObjectIdCollection)
+            For Each id As ObjectId In ids
+                If Not _entities.Contains(id) Then _entities.Add(id)
+            Next
         End Sub
 
         Public ReadOnly Property Name As String
@@ -318,6 +337,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
         End Sub
 
+        Public Sub New(pointer1 As Point3d, pointer2 As Point3d, pointer3 As Point3d, pointer4 As Point3d, edge1visibility As Boolean, edge2visibility As Boolean, edge3visibility As Boolean, edge4visibility As Boolean)
+            _points = {pointer1, pointer2, pointer3, pointer4}
+            _hidden = {Not edge1visibility, Not edge2visibility, Not edge3visibility, Not edge4visibility}
+        End Sub
+
         Public Function GetVertexAt(index As Short) As Point3d
             If index < 0 OrElse index > 3 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidIndex, ErrorStatus), "eInvalidIndex")
             Return _points(index)
@@ -342,8 +366,39 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _elevation As Double
         Friend _normal As Vector3d = Vector3d.ZAxis
         Friend _associative As Boolean
+        Friend _patternScale As Double = 1.0
 
-        Friend Sub New()
+        Public Sub New()
+        End Sub
+
+        Public Sub SetHatchPattern(patType As HatchPatternType, patName As String)
+            _pattern = patName
+        End Sub
+
+        Public Property PatternScale As Double
+            Get
+                Return _patternScale
+            End Get
+            Set(value As Double)
+                _patternScale = value
+            End Set
+        End Property
+
+        Public Property Associative As Boolean
+            Get
+                Return _associative
+            End Get
+            Set(value As Boolean)
+                _associative = value
+            End Set
+        End Property
+
+        ' A loop traced along the outline of each entity (the stand-in keeps the points, not the link).
+        Public Sub AppendLoop(loopType As HatchLoopTypes, dbObjIds As ObjectIdCollection)
+            For Each id As ObjectId In dbObjIds
+                Dim e As Entity = TryCast(id.Target, Entity)
+                If e IsNot Nothing Then _loops.Add(Poly.Tessellate(e.GetSegments()))
+            Next
         End Sub
 
         Public Property Elevation As Double
@@ -416,7 +471,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _normal As Vector3d = Vector3d.ZAxis
         Friend _styleId As ObjectId
 
-        Friend Sub New()
+        Public Sub New()
+        End Sub
+
+        Public Sub AppendSegment(newVertex As Point3d)
+            _vertices.Add(newVertex)
         End Sub
 
         Public ReadOnly Property NumberOfVertices As Integer
@@ -1399,6 +1458,32 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _faceColors.Clear()
         End Sub
 
+        Public ReadOnly Property SmoothLevel As Integer
+            Get
+                Return _level
+            End Get
+        End Property
+
+        ' The faces of a subdivision mesh, surface or solid as a vertex list and a face list (count then indices).
+        Public Shared Function GetObjectMesh(entity As Entity, faceterData As MeshFaceterData) As MeshDataCollection
+            Dim m As MeshData = Nothing
+            If TypeOf entity Is SubDMesh Then m = DirectCast(entity, SubDMesh)._mesh
+            If TypeOf entity Is Surface Then m = DirectCast(entity, Surface)._mesh
+            If TypeOf entity Is Solid3d Then m = DirectCast(entity, Solid3d)._mesh
+            If m Is Nothing OrElse m.Faces.Count = 0 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
+            Dim r As New MeshDataCollection()
+            For Each p As Point3d In m.Vertices
+                r.VertexArray.Add(p)
+            Next
+            For Each f As Integer() In m.Faces
+                r.FaceArray.Add(f.Length)
+                For Each i As Integer In f
+                    r.FaceArray.Add(i)
+                Next
+            Next
+            Return r
+        End Function
+
         Public Sub SetSubentColor(id As SubentityId, color As Autodesk.AutoCAD.Colors.Color)
             Dim k As Integer = CInt(id.IndexPtr.ToInt64())
             If k < 0 OrElse k >= _mesh.Faces.Count Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidIndex, ErrorStatus), "eInvalidIndex")
@@ -1448,6 +1533,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _mesh.Vertices(i) = _mesh.Vertices(i).TransformBy(transform)
             Next
         End Sub
+    End Class
+
+    ' Faceting settings for SubDMesh.GetObjectMesh; the stand-in's meshes are already faceted, so none are kept.
+    Public Class MeshFaceterData
+        Public Sub New()
+        End Sub
+    End Class
+
+    ' The result of SubDMesh.GetObjectMesh.
+    Public Class MeshDataCollection
+        Public ReadOnly Property VertexArray As New Point3dCollection()
+        Public ReadOnly Property FaceArray As New Int32Collection()
     End Class
 
     ' Polyface and polygon meshes: their vertices are separate objects, enumerated by id.
@@ -1780,7 +1877,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _margin As Double = 0.06
         Friend _dataLink As String = ""
 
-        Friend Sub New()
+        Public Sub New()
             MyBase.New(Point3d.Origin, ObjectId.Null)
         End Sub
 
@@ -1797,6 +1894,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For i As Integer = 1 To rows * columns
                 _cells.Add(New TableCellData())
             Next
+        End Sub
+
+        ' Empty cells; rows and columns as high and wide as the first ones were (else text-height based).
+        Public Sub SetSize(rows As Integer, columns As Integer)
+            SetSize(rows, columns, If(_rowHeights.Count > 0, _rowHeights(0), _textHeight + 2 * _margin), If(_colWidths.Count > 0, _colWidths(0), 10 * _textHeight))
+        End Sub
+
+        Public Sub SetRowHeight(height As Double)
+            _rowHeights = Enumerable.Repeat(height, _rowHeights.Count).ToList()
+        End Sub
+
+        Public Sub SetColumnWidth(width As Double)
+            _colWidths = Enumerable.Repeat(width, _colWidths.Count).ToList()
         End Sub
 
         Public ReadOnly Property Rows As RowsCollection

@@ -248,7 +248,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class RegAppTableRecord
         Inherits SymbolTableRecord
-        Friend Sub New()
+        Public Sub New()
         End Sub
     End Class
 
@@ -258,16 +258,26 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
     End Class
 
+    ' A view: its centre, height and width in drawing units (plan view; a new drawing shows 0,0 to 420,297).
     Public Class ViewTableRecord
         Inherits SymbolTableRecord
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        Public Property CenterPoint As New Geometry.Point2d(210, 148.5)
+        Public Property Height As Double = 297
+        Public Property Width As Double = 420
     End Class
 
+    ' A viewport; "*Active" holds the view of the drawing window.
     Public Class ViewportTableRecord
         Inherits SymbolTableRecord
         Friend Sub New()
         End Sub
+
+        Public Property CenterPoint As New Geometry.Point2d(210, 148.5)
+        Public Property Height As Double = 297
+        Public Property Width As Double = 420
     End Class
 
     Public NotInheritable Class SymbolUtilityServices
