@@ -6,40 +6,9 @@ Imports Microsoft.Win32
 ' own registration call and run without Initialize.
 Public Class ToolPacTests
 
-    Private Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
-    Private Shared ReadOnly Loaded As New Lazy(Of Boolean)(Function()
-                                                              OnUi(Sub()
-                                                                       HostStandIn.NewDocument()
-                                                                       HostStandIn.Register(GetType(ToolPac.AppCommands).Assembly)
-                                                                   End Sub)
-                                                              Return True
-                                                          End Function)
-
     Public Sub New()
-        Registry.CurrentUser.DeleteSubKeyTree("Software\ToolPac", False)
-        If Directory.Exists(Path.Combine(Bin, "Data")) Then Directory.Delete(Path.Combine(Bin, "Data"), True)
-        Dim unused = Loaded.Value
-        Answer = Nothing
+        Fresh()
     End Sub
-
-    ' What the host wrote while act ran, on the thread that holds the forms.
-    Private Shared Function Output(act As Action) As String
-        Dim was = Console.Out, sw As New StringWriter
-        Console.SetOut(sw)
-        Try
-            OnUi(Sub()
-                     Watch()
-                     act()
-                 End Sub)
-        Finally
-            Console.SetOut(was)
-        End Try
-        Return sw.ToString
-    End Function
-
-    Private Shared Function Reg(section As String, name As String) As Object
-        Return Registry.GetValue("HKEY_CURRENT_USER\Software\ToolPac\" & section, name, Nothing)
-    End Function
 
     <Fact>
     Public Sub Start_InTheHost_TheLicenceRefusesAndThePluginStaysDisabled()
