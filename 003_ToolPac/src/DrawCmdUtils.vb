@@ -561,7 +561,7 @@ Public Module DrawCmdUtils
 
         ' select objects
         Dim tvs As New List(Of TypedValue)()
-        tvs.Add(New TypedValue(CInt(DxfCode.Operator), "INSERT,POINT"))
+        tvs.Add(New TypedValue(CInt(DxfCode.Start), "INSERT,POINT"))
         SupExtEditor.EchoString(SupExtEditor.ActEdt(), "DS> Select Nodal Objects ...", True)
         Dim selFtr As New SelectionFilter(tvs.ToArray())
         Dim psrSel As PromptSelectionResult = SupExtEditor.ActEdt().GetSelection(selFtr)
@@ -733,7 +733,7 @@ Public Module DrawCmdUtils
         End If
 
         ' resave dic to registry
-        GenRegistry.RegPutValue("ToolPac", regCmd, "KeyInd", dicCnt)
+        GenRegistry.RegPutValue("ToolPac", regCmd, "KeyInd", pirSel.Value)
         ' All templates, including the built-in defaults and any new one, are written back so they
         ' persist.
         For Each frmKvp As KeyValuePair(Of String, String) In dicFields

@@ -220,14 +220,6 @@ Public Class BlkSumReport
     End Sub
 End Class
 
-Public Class CtlDwgProc
-    Inherits UserControl
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public PrcLst As DataGridView
-End Class
-
 Public Class DimOverride
     Inherits Form
     Public Sub New()
@@ -240,17 +232,6 @@ Public Class DimReport
     Public Sub New()
         Throw New NotImplementedException("pending")
     End Sub
-End Class
-
-Public Class DirTreeX
-    Inherits UserControl
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public ImgLgt As ImageList
-    Public Path As String
-    Public Event PathSelected(sender As Object, e As EventArgs)
-    Public TreVue As TreeView
 End Class
 
 Public Class DisFltDwgStrip
@@ -317,146 +298,6 @@ Public Class DisOrderByLayer
 End Class
 
 Public Class DisVueSetLayout
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DrawGridGen
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DrawTextOutline
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgCatalog
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgCompDetail
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgCompMulti
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgEditor
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgEduScan
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgHistory
-    Inherits UserControl
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgImpFilter
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgImpUCS
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgImpView
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgInsMulti
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgOpen
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgProcess
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgPropsPaste
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgPurgeBak
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgPushObjs
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgQuery
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgRenFiles
-    Inherits Form
-    Public Sub New()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Class
-
-Public Class DwgSaveClose
     Inherits Form
     Public Sub New()
         Throw New NotImplementedException("pending")
@@ -980,12 +821,6 @@ Public Module BlkCmdUtils
     End Sub
 End Module
 
-Public Module FacCmdUtils
-    Public Sub FaceCmds()
-        Throw New NotImplementedException("pending")
-    End Sub
-End Module
-
 Public Module HatchCmdUtils
     Public Sub SetCurrent()
         Throw New NotImplementedException("pending")
@@ -1053,15 +888,6 @@ Public Module PendingCmdUtils
     Public Sub Audit()
         Throw New NotImplementedException("pending")
     End Sub
-    Public Sub BackupAll()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub BackupCur()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub BackupFol()
-        Throw New NotImplementedException("pending")
-    End Sub
     Public Sub BreatAtPoint()
         Throw New NotImplementedException("pending")
     End Sub
@@ -1083,25 +909,7 @@ Public Module PendingCmdUtils
     Public Sub ClosestTwoObjects()
         Throw New NotImplementedException("pending")
     End Sub
-    Public Sub CollectionAttach()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub CollectionLoad()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub CollectionQuickLoad()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub CollectionQuickSave()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub CollectionSave()
-        Throw New NotImplementedException("pending")
-    End Sub
     Public Sub CollectPoints()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub ConvertFormat()
         Throw New NotImplementedException("pending")
     End Sub
     Public Sub ConvexHull()
@@ -1218,12 +1026,6 @@ Public Module PendingCmdUtils
     Public Sub NestedList()
         Throw New NotImplementedException("pending")
     End Sub
-    Public Sub OpenBackup()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub OpenMove(A1 As Object)
-        Throw New NotImplementedException("pending")
-    End Sub
     Public Sub Origin()
         Throw New NotImplementedException("pending")
     End Sub
@@ -1242,28 +1044,10 @@ Public Module PendingCmdUtils
     Public Sub ProfileProps()
         Throw New NotImplementedException("pending")
     End Sub
-    Public Sub PropsCommand()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub PropsCopy()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub PropsExport()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub PropsImport()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub PurgeLocks()
-        Throw New NotImplementedException("pending")
-    End Sub
     Public Sub PurgeUnused()
         Throw New NotImplementedException("pending")
     End Sub
     Public Sub QuarterSnap()
-        Throw New NotImplementedException("pending")
-    End Sub
-    Public Sub Recover()
         Throw New NotImplementedException("pending")
     End Sub
     Public Sub RectangleList()

@@ -59,6 +59,11 @@ Public Module SupExtDrawing
         Return DwgFmt.Where(Function(f) f.Version <> 0 AndAlso VerLst.Contains(f.Version)).Select(Function(f) f.Year).ToList
     End Function
 
+    ''' <summary>The DwgVersion of a release year from SaveFormats (Current for any other text).</summary>
+    Public Function SaveVersion(ByVal YerStr As String) As DwgVersion
+        Return DwgFmt.Where(Function(f) f.Year = YerStr AndAlso f.Version <> 0).Select(Function(f) CType(f.Version, DwgVersion)).DefaultIfEmpty(DwgVersion.Current).First
+    End Function
+
     ''' <summary>
     ''' File details, format, summary and (with GetBmp) preview of a drawing file. Created and
     ''' Modified are the file's times; a file the host cannot read gives an empty summary.

@@ -169,14 +169,12 @@ Public Module SupExtEditor
         Core.Application.DocumentManager.Open(FilNam, RedOnl)
     End Sub
 
-    ''' <summary>Makes the open document with this path (or file name) the active one.</summary>
+    ''' <summary>Makes the open document with this path (else the first with its file name) the active one.</summary>
     Public Sub Activate(ByVal Edt As Editor, ByVal DwgNam As String)
-        For Each WrkDoc As Document In Core.Application.DocumentManager
-            If String.Equals(WrkDoc.Name, DwgNam, StringComparison.OrdinalIgnoreCase) OrElse
-               String.Equals(Path.GetFileName(WrkDoc.Name), Path.GetFileName(DwgNam), StringComparison.OrdinalIgnoreCase) Then
-                Core.Application.DocumentManager.MdiActiveDocument = WrkDoc : Exit Sub
-            End If
-        Next
+        Dim DocLst As List(Of Document) = Core.Application.DocumentManager.Cast(Of Document).ToList
+        Dim WrkDoc As Document = If(DocLst.FirstOrDefault(Function(d) String.Equals(d.Name, DwgNam, StringComparison.OrdinalIgnoreCase)),
+                                    DocLst.FirstOrDefault(Function(d) String.Equals(Path.GetFileName(d.Name), Path.GetFileName(DwgNam), StringComparison.OrdinalIgnoreCase)))
+        If WrkDoc IsNot Nothing Then Core.Application.DocumentManager.MdiActiveDocument = WrkDoc
     End Sub
 
     ''' <summary>Title of the host's main window; a host without one is named with its drawing, as a title shows them.</summary>
@@ -197,10 +195,14 @@ Public Module SupExtEditor
 
     ''' <summary>
     ''' Erases the blocks, layers and linetypes nothing refers to. A block used only inside another
-    ''' unused block goes on the next call.
+    ''' unused block goes on the next call. The Database form gives the number erased.
     ''' </summary>
     Public Sub PurgeAll(ByVal Edt As Editor)
-        Dim Dbs As Database = Edt.Document.Database
+        PurgeAll(Edt.Document.Database)
+    End Sub
+
+    Public Function PurgeAll(ByVal Dbs As Database) As Integer
+        Dim PurCnt As Integer
         Using Trn As Transaction = Dbs.TransactionManager.StartTransaction
             Dim UsdOid As New HashSet(Of ObjectId) From {Dbs.Clayer, Dbs.Celtype}
             Dim BlkTbl As BlockTable = Trn.GetObject(Dbs.BlockTableId, OpenMode.ForRead)
@@ -219,12 +221,13 @@ Public Module SupExtEditor
                     If UsdOid.Contains(RecOid) OrElse SymRec.IsDependent OrElse SymRec.Name.StartsWith("*") OrElse
                        KeeNam.Contains(SymRec.Name, StringComparer.OrdinalIgnoreCase) Then Continue For
                     If TypeOf SymRec Is BlockTableRecord AndAlso CType(SymRec, BlockTableRecord).IsLayout Then Continue For
-                    SymRec.UpgradeOpen() : SymRec.Erase()
+                    SymRec.UpgradeOpen() : SymRec.Erase() : PurCnt += 1
                 Next
             Next
             Trn.Commit()
         End Using
-    End Sub
+        Return PurCnt
+    End Function
 
 #End Region
 

@@ -19,7 +19,12 @@ Public Module Plugin
         If Directory.Exists(Path.Combine(Bin, "Data")) Then Directory.Delete(Path.Combine(Bin, "Data"), True)
         Dim unused = Loaded.Value
         Answer = Nothing
-        OnUi(Sub() HostStandIn.NewDocument())
+        OnUi(Sub()
+                 For Each d In Application.DocumentManager.Cast(Of Document).ToList
+                     d.CloseAndDiscard()
+                 Next
+                 HostStandIn.NewDocument()
+             End Sub)
     End Sub
 
     ' What the host wrote while act ran, on the thread that holds the forms.

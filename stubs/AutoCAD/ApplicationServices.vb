@@ -485,6 +485,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Function
     End Class
 
+    ' Closing a document: its drawing saved to a file first, or its changes dropped.
+    Public Module DocumentExtension
+        <System.Runtime.CompilerServices.Extension()> Public Sub CloseAndSave(doc As Document, fileName As String)
+            doc.Database.SaveAs(fileName, DwgVersion.Current)
+            Core.Application.DocumentManager.Close(doc)
+        End Sub
+
+        <System.Runtime.CompilerServices.Extension()> Public Sub CloseAndDiscard(doc As Document)
+            Core.Application.DocumentManager.Close(doc)
+        End Sub
+    End Module
+
 #Region "Late-bound application object"
 
     ' Reached only through Object (late binding): Application.AcadApplication and Application.MenuGroups.

@@ -647,13 +647,18 @@ Namespace Autodesk.AutoCAD.EditorInput
             HostConsole.Write(message)
         End Sub
 
+        ' The temporary vectors on screen (from, to) until the next regeneration (stand-in only, for tests).
+        Public ReadOnly Property Vectors As New List(Of Point3d())
+
         Public Sub Regen()
+            Vectors.Clear()
         End Sub
 
         Public Sub UpdateScreen()
         End Sub
 
         Public Sub DrawVector(from As Point3d, [to] As Point3d, color As Integer, drawHighlighted As Boolean)
+            Vectors.Add({from, [to]})
         End Sub
 
         ' The view of the drawing window is the drawing's "*Active" viewport.

@@ -119,10 +119,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property PathName As String
+        Public Property PathName As String
             Get
                 Return _pathName
             End Get
+            Set(value As String)
+                _pathName = If(value, "")
+            End Set
         End Property
 
         Public ReadOnly Property LayoutId As ObjectId
@@ -376,7 +379,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _tag As String = ""
         Friend _prompt As String = ""
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
 
         Public Property Tag As String
@@ -659,5 +662,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum ClipBoundaryType
         Poly = 2
     End Enum
+
+    Public Enum DuplicateRecordCloning
+        Ignore = 1
+        Replace = 2
+    End Enum
+
+    ' The ids of a WblockCloneObjects run (the stand-in keeps none).
+    Public Class IdMapping
+        Inherits DisposableWrapper
+        Public Sub New()
+        End Sub
+    End Class
 
 End Namespace

@@ -540,6 +540,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
+        Public Shadows ReadOnly Property Length As Double
+            Get
+                Return _start.DistanceTo(_end)
+            End Get
+        End Property
+
         Public Overrides Property Closed As Boolean
             Get
                 Return False

@@ -550,6 +550,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _extMin As Point3d
         Friend _extMax As Point3d
         Friend _layerStates As New Dictionary(Of String, List(Of LayerStateEntry))(StringComparer.OrdinalIgnoreCase)
+        Friend _version As DwgVersion = DwgVersion.Current
 
         Public Event BeginSave As EventHandler(Of DatabaseIOEventArgs)
         Public Event ObjectAppended As EventHandler(Of ObjectEventArgs)
@@ -828,6 +829,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _currentSpaceId = id
         End Sub
 
+        ' The format the drawing file was last saved in (SaveAs keeps it in the file).
+        Public ReadOnly Property OriginalFileVersion As DwgVersion
+            Get
+                Return _version
+            End Get
+        End Property
+
         Public ReadOnly Property FingerprintGuid As String
             Get
                 Return _fingerprint
@@ -899,6 +907,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If ext.IsSet Then _extMin = ext.MinPoint : _extMax = ext.MaxPoint
         End Sub
 
+        ' A new external reference block of that name for the drawing file (its content stays in the file).
+        Public Function AttachXref(fileName As String, blockName As String) As ObjectId
+            If Not File.Exists(fileName) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.FileNotFound, ErrorStatus), "eFileNotFound")
+            Return TableOf(Of BlockTableRecord)().Add(New BlockTableRecord() With {.Name = blockName, ._pathName = Path.GetFullPath(fileName)})
+        End Function
+
         Public Sub DetachXref(xrefId As ObjectId)
             Dim btr = TryCast(xrefId.Target, BlockTableRecord)
             If btr Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eInvalidInput")
@@ -961,6 +975,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 DbStore.LoadingDb = prev
             End Try
             If Objects.Count > 0 Then _nextHandle = Math.Max(_nextHandle, Objects.Keys.Max() + 1)
+            ' Layer state names ignore case, as before the save (the file keeps the entries, not the comparer).
+            _layerStates = New Dictionary(Of String, List(Of LayerStateEntry))(_layerStates, StringComparer.OrdinalIgnoreCase)
             For Each o In Objects.Values.ToList()
                 o.OnLoaded()
             Next
@@ -978,6 +994,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             RaiseEvent BeginSave(Me, New DatabaseIOEventArgs(fileName))
             Dim full = Path.GetFullPath(fileName)
             Dim tmp = full & ".tmp"
+            _version = version
             Using w As New StreamWriter(tmp, False, New System.Text.UTF8Encoding(False))
                 Save(w)
             End Using
@@ -998,6 +1015,78 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Using
             d._fingerprint = "{" & Guid.NewGuid().ToString().ToUpperInvariant() & "}"
             Return d
+        End Function
+
+        ' Makes or redefines the block blockName from copies of the model space entities of dataBase (with what they use).
+        Public Function Insert(blockName As String, dataBase As Database, preserveSourceDatabase As Boolean) As ObjectId
+            Dim bt = TableOf(Of BlockTableRecord)()
+            Dim blk = TryCast(bt.Lookup(blockName), BlockTableRecord)
+            If blk Is Nothing Then
+                blk = New BlockTableRecord() With {.Name = blockName}
+                bt.Add(blk)
+            End If
+            For Each e In blk.Entities()
+                Geo.Touch(e)
+                e.Erase()
+            Next
+            For Each e In DirectCast(dataBase.ModelSpaceId.Target, BlockTableRecord).Entities()
+                CloneEntity(e, blk)
+            Next
+            Return blk.ObjectId
+        End Function
+
+        ' Copies another database's objects here: entities into the block table record ownerId (with the layers,
+        ' linetypes, styles and blocks they use), symbol table records into their table, where a taken name is kept
+        ' (Ignore) or replaced (Replace; a block is always kept).
+        Public Sub WblockCloneObjects(identifiers As ObjectIdCollection, ownerId As ObjectId, mapping As IdMapping, cloning As DuplicateRecordCloning, deferTranslation As Boolean)
+            For Each id As ObjectId In identifiers
+                Dim r = TryCast(id.Target, SymbolTableRecord)
+                If r IsNot Nothing Then CloneRecord(r, cloning = DuplicateRecordCloning.Replace) Else CloneEntity(DirectCast(id.Target, Entity), DirectCast(ownerId.Target, BlockTableRecord))
+            Next
+        End Sub
+
+        Private Function CloneRecord(r As SymbolTableRecord, replace As Boolean) As ObjectId
+            Dim tbl = {_blockTableId, _layerTableId, _textStyleTableId, _linetypeTableId, _dimStyleTableId, _regAppTableId, _ucsTableId, _viewTableId, _viewportTableId}.
+                Select(Function(t) DirectCast(t.Target, SymbolTable)).First(Function(t) t.GetType() Is r._ownerId.Target.GetType())
+            Dim old = tbl.Lookup(r._name), blk = TryCast(r, BlockTableRecord)
+            If old IsNot Nothing AndAlso (Not replace OrElse blk IsNot Nothing) Then Return old.ObjectId
+            If old IsNot Nothing Then Geo.Touch(old) : old.Erase()
+            Dim c = Copied(r)
+            If blk IsNot Nothing Then
+                With DirectCast(c, BlockTableRecord) : ._entities = New List(Of ObjectId) : ._layoutId = ObjectId.Null : ._drawOrderTableId = ObjectId.Null : End With
+            End If
+            If TypeOf r Is LayerTableRecord Then CloneNamed(Of LinetypeTableRecord)(r._db, DirectCast(r, LayerTableRecord)._linetype)
+            tbl.Add(c)
+            If blk IsNot Nothing Then blk.Entities().ForEach(Sub(e) CloneEntity(e, DirectCast(c, BlockTableRecord)))
+            Return c.ObjectId
+        End Function
+
+        Private Sub CloneNamed(Of T As SymbolTableRecord)(src As Database, name As String)
+            Dim r = src.TableOf(Of T)().Lookup(name)
+            If r IsNot Nothing Then CloneRecord(r, False)
+        End Sub
+
+        Private Sub CloneEntity(e As Entity, owner As BlockTableRecord)
+            Dim c = Copied(e)
+            owner.AppendEntity(c)
+            Dim br = TryCast(e, BlockReference)
+            If br Is Nothing Then Return
+            For Each a In br._attributes.Select(Function(i) TryCast(i.Target, AttributeReference)).Where(Function(x) x IsNot Nothing AndAlso Not x._erased)
+                DirectCast(c, BlockReference).AttributeCollection.AppendAttribute(Copied(a))
+            Next
+        End Sub
+
+        ' A copy whose layer, linetype and record ids name records here (copied when missing); other outside ids are dropped.
+        Private Function Copied(Of T As DBObject)(o As T) As T
+            Dim c = DirectCast(o.Clone(), T), e = TryCast(o, Entity)
+            If e IsNot Nothing Then CloneNamed(Of LayerTableRecord)(e._db, e._layer) : CloneNamed(Of LinetypeTableRecord)(e._db, e._linetype)
+            For Each f In DbStore.KeptFields(c.GetType()).Where(Function(x) x.FieldType Is GetType(ObjectId))
+                Dim id = DirectCast(f.GetValue(c), ObjectId)
+                If id.IsNull OrElse id.Db Is Me Then Continue For
+                Dim r = TryCast(id.Target, SymbolTableRecord)
+                f.SetValue(c, If(r Is Nothing, ObjectId.Null, CloneRecord(r, False)))
+            Next
+            Return c
         End Function
 
         ' A new database whose model space holds the block's entities (moved so the block's base point is the origin).

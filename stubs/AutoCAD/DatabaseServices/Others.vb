@@ -1117,18 +1117,70 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim pts As List(Of Point3d) = Poly.Tessellate(segs)
             r._loops.Add(pts)
             Dim n As Vector3d = Poly.NormalOf(pts)
+            ' A polyline's region keeps the polyline's normal, whichever way its loop runs.
+            If TypeOf template Is Polyline AndAlso n.DotProduct(CType(template, Polyline).Normal) < 0 Then n = n.Negate()
             If Not n.IsZeroLength Then r._normal = n.GetNormal()
             Return r
         End Function
 
-        ' Union keeps both regions' loops (overlaps are not merged); subtraction and intersection are not supported.
+        ' Union merges both regions' loops where they overlap or share edges; subtraction and intersection are not supported.
         Public Sub BooleanOperation(operation As BooleanOperationType, otherRegion As Region)
             If operation <> BooleanOperationType.BoolUnite Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.NotApplicable, ErrorStatus), "eNotApplicable")
-            For Each l In otherRegion._loops
-                _loops.Add(New List(Of Point3d)(l))
-            Next
+            ' Every loop runs counterclockwise about the normal, so an edge two loops share runs once each way and drops out.
+            ' Edges are cut where they cross the other region's edges; the pieces inside the other region drop out too.
+            Dim ccw = Function(r As Region) r._loops.Select(Function(l) If(Poly.NormalOf(l).DotProduct(_normal) < 0, Enumerable.Reverse(l).ToList(), l)).ToList()
+            Dim mine = ccw(Me), theirs = ccw(otherRegion)
+            Dim minePcs = Pieces(mine, theirs), theirPcs = Pieces(theirs, mine)
+            Dim edges = minePcs.Concat(theirPcs).ToList()
+            Dim kept = edges.Where(Function(e) Not edges.Any(Function(o) o(0).DistanceTo(e(1)) <= Geo.Tol AndAlso o(1).DistanceTo(e(0)) <= Geo.Tol) AndAlso
+                                       Not Inside(e(0) + (e(1) - e(0)) * 0.5, If(minePcs.Contains(e), theirs, mine))).ToList()
+            If kept.Count = edges.Count Then
+                _loops.AddRange(otherRegion._loops.Select(Function(l) New List(Of Point3d)(l)))
+            Else
+                _loops.Clear()
+                While kept.Count > 0
+                    Dim lp As New List(Of Point3d), cur As Point3d() = kept(0)
+                    kept.RemoveAt(0)
+                    Do
+                        lp.Add(cur(0))
+                        Dim nxt As Integer = kept.FindIndex(Function(e) e(0).DistanceTo(cur(1)) <= Geo.Tol)
+                        If nxt < 0 Then Exit Do
+                        cur = kept(nxt) : kept.RemoveAt(nxt)
+                    Loop
+                    _loops.Add(lp)
+                End While
+            End If
             otherRegion._loops.Clear()
         End Sub
+
+        ' The edges of loops a, cut where they cross the edges of loops b.
+        Private Shared Function Pieces(a As List(Of List(Of Point3d)), b As List(Of List(Of Point3d))) As List(Of Point3d())
+            Dim bSegs = b.SelectMany(Function(l) Geo.LineSegs(l, True)).ToList()
+            Dim result As New List(Of Point3d())
+            For Each l In a
+                For i As Integer = 0 To l.Count - 1
+                    Dim p0 = l(i), p1 = l((i + 1) Mod l.Count)
+                    Dim cuts = bSegs.SelectMany(Function(s) Geo.Intersect(CurveSeg.Line(p0, p1), s, False, False)).Concat({p0, p1}).OrderBy(Function(p) p.DistanceTo(p0)).ToList()
+                    For k As Integer = 0 To cuts.Count - 2
+                        If cuts(k).DistanceTo(cuts(k + 1)) > Geo.Tol Then result.Add({cuts(k), cuts(k + 1)})
+                    Next
+                Next
+            Next
+            Return result
+        End Function
+
+        ' Whether p lies inside loops (even-odd, in the plane of the normal); a point on an edge is not.
+        Private Function Inside(p As Point3d, loops As List(Of List(Of Point3d))) As Boolean
+            Dim q = Geo.ToOcs(p, _normal), hit = False
+            For Each l In loops
+                For i As Integer = 0 To l.Count - 1
+                    Dim a = Geo.ToOcs(l(i), _normal), c = Geo.ToOcs(l((i + 1) Mod l.Count), _normal), d = c - a
+                    If d.Length > 0 AndAlso (a + d * Math.Max(0, Math.Min(1, (q - a).DotProduct(d) / d.DotProduct(d)))).DistanceTo(q) <= Geo.Tol Then Return False
+                    If (a.Y > q.Y) <> (c.Y > q.Y) AndAlso q.X < a.X + (q.Y - a.Y) * (c.X - a.X) / (c.Y - a.Y) Then hit = Not hit
+                Next
+            Next
+            Return hit
+        End Function
 
         Friend ReadOnly Property Area As Double
             Get
@@ -1470,6 +1522,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If TypeOf entity Is SubDMesh Then m = DirectCast(entity, SubDMesh)._mesh
             If TypeOf entity Is Surface Then m = DirectCast(entity, Surface)._mesh
             If TypeOf entity Is Solid3d Then m = DirectCast(entity, Solid3d)._mesh
+            If TypeOf entity Is PolyFaceMesh Then m = DirectCast(entity, PolyFaceMesh).FaceMesh()
+            If TypeOf entity Is PolygonMesh Then m = DirectCast(entity, PolygonMesh).FaceMesh()
             If m Is Nothing OrElse m.Faces.Count = 0 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
             Dim r As New MeshDataCollection()
             For Each p As Point3d In m.Vertices
@@ -1554,8 +1608,35 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend _vertexIds As New List(Of ObjectId)
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        ' Vertices and face records join the mesh once it is in a database, as in the host.
+        Public Function AppendVertex(vertexToAppend As PolyFaceMeshVertex) As ObjectId
+            Return AppendSub(vertexToAppend)
+        End Function
+
+        Public Function AppendFaceRecord(faceRecord As FaceRecord) As ObjectId
+            Return AppendSub(faceRecord)
+        End Function
+
+        Private Function AppendSub(v As Entity) As ObjectId
+            If _db Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eNoDatabase")
+            Geo.Touch(Me)
+            _vertexIds.Add(_db.AddObject(v, ObjectId))
+            Return v.ObjectId
+        End Function
+
+        ' The faces of the face records (1-based vertex numbers, negative for a hidden edge, 0 for none).
+        Friend Function FaceMesh() As MeshData
+            Dim m As New MeshData()
+            Dim subs = _vertexIds.Select(Function(id) id.Target).Where(Function(o) o IsNot Nothing AndAlso Not o._erased).ToList()
+            m.Vertices.AddRange(subs.OfType(Of PolyFaceMeshVertex)().Select(Function(v) v._position))
+            For Each f In subs.OfType(Of FaceRecord)()
+                m.Faces.Add(f._index.Where(Function(i) i <> 0).Select(Function(i) Math.Abs(i) - 1).ToArray())
+            Next
+            Return m
+        End Function
 
         Private Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _vertexIds.Where(Function(id) Not id.IsErased).ToList().GetEnumerator()
@@ -1591,6 +1672,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
         End Sub
 
+        Public Sub New(position As Point3d)
+            _position = position
+        End Sub
+
         Public Property Position As Point3d
             Get
                 Return _position
@@ -1601,6 +1686,25 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
     End Class
 
+    ' A face of a polyface mesh: four vertex numbers.
+    Public Class FaceRecord
+        Inherits Entity
+
+        Friend _index As Short() = New Short(3) {}
+
+        Public Sub New(vertexIndex1 As Short, vertexIndex2 As Short, vertexIndex3 As Short, vertexIndex4 As Short)
+            _index = {vertexIndex1, vertexIndex2, vertexIndex3, vertexIndex4}
+        End Sub
+
+        Public Function GetVertexAt(faceIndex As Short) As Short
+            Return _index(faceIndex)
+        End Function
+    End Class
+
+    Public Enum PolyMeshType
+        SimpleMesh = 0
+    End Enum
+
     Public Class PolygonMesh
         Inherits Entity
         Implements IEnumerable
@@ -1608,9 +1712,38 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _vertexIds As New List(Of ObjectId)
         Friend _mSize As Integer
         Friend _nSize As Integer
+        Friend _closed As Boolean() = {False, False}
+        Friend _pending As New List(Of Point3d)
 
         Friend Sub New()
         End Sub
+
+        ' An m by n grid of vertices, row by row; they join the database with the mesh.
+        Public Sub New(meshType As PolyMeshType, mSize As Integer, nSize As Integer, vertices As Point3dCollection, isMClosed As Boolean, isNClosed As Boolean)
+            If vertices.Count <> mSize * nSize Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
+            _mSize = mSize : _nSize = nSize : _closed = {isMClosed, isNClosed}
+            For Each p As Point3d In vertices : _pending.Add(p) : Next
+        End Sub
+
+        Friend Overrides Sub OnAddedToDatabase()
+            For Each p In _pending
+                _vertexIds.Add(_db.AddObject(New PolygonMeshVertex() With {._position = p}, ObjectId))
+            Next
+            _pending.Clear()
+        End Sub
+
+        ' One four-sided face per grid cell, closing rows and columns that are closed.
+        Friend Function FaceMesh() As MeshData
+            Dim m As New MeshData()
+            m.Vertices.AddRange(_vertexIds.Select(Function(id) DirectCast(id.Target, PolygonMeshVertex)._position))
+            For i As Integer = 0 To If(_closed(0), _mSize, _mSize - 1) - 1
+                For j As Integer = 0 To If(_closed(1), _nSize, _nSize - 1) - 1
+                    Dim i1 As Integer = (i + 1) Mod _mSize, j1 As Integer = (j + 1) Mod _nSize
+                    m.Faces.Add({i * _nSize + j, i * _nSize + j1, i1 * _nSize + j1, i1 * _nSize + j})
+                Next
+            Next
+            Return m
+        End Function
 
         Private Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _vertexIds.Where(Function(id) Not id.IsErased).ToList().GetEnumerator()

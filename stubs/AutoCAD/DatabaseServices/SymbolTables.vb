@@ -77,6 +77,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     Dim other = tbl.Lookup(value)
                     If other IsNot Nothing AndAlso other IsNot Me Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.DuplicateKey, ErrorStatus), "eDuplicateRecordName")
                 End If
+                ' Entities (and layers) name their layer and linetype here, so they follow a rename as they follow the id in the host.
+                If _db IsNot Nothing AndAlso (TypeOf Me Is LayerTableRecord OrElse TypeOf Me Is LinetypeTableRecord) Then
+                    For Each o In _db.Objects.Values
+                        Dim e = TryCast(o, Entity), l = TryCast(o, LayerTableRecord)
+                        If e IsNot Nothing AndAlso TypeOf Me Is LayerTableRecord AndAlso String.Equals(e._layer, _name, StringComparison.OrdinalIgnoreCase) Then Geo.Touch(e) : e._layer = value
+                        If e IsNot Nothing AndAlso TypeOf Me Is LinetypeTableRecord AndAlso String.Equals(e._linetype, _name, StringComparison.OrdinalIgnoreCase) Then Geo.Touch(e) : e._linetype = value
+                        If l IsNot Nothing AndAlso TypeOf Me Is LinetypeTableRecord AndAlso String.Equals(l._linetype, _name, StringComparison.OrdinalIgnoreCase) Then Geo.Touch(l) : l._linetype = value
+                    Next
+                End If
                 _name = value
             End Set
         End Property
@@ -254,8 +263,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class UcsTableRecord
         Inherits SymbolTableRecord
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        Public Property Origin As Geometry.Point3d
     End Class
 
     ' A view: its centre, height and width in drawing units (plan view; a new drawing shows 0,0 to 420,297).
