@@ -31,8 +31,7 @@ Partial Public Module DwgCmdUtils
     ''' </summary>
     Private Sub FilRewrite(ByVal DwgFil As String, ByVal DwgVer As DwgVersion)
         Dim TmpFil As String = Path.ChangeExtension(DwgFil, ".tmp")
-        Using DwgDat As New Database(False, True)
-            DwgDat.ReadDwgFile(DwgFil, FileShare.ReadWrite, False, Nothing)
+        Using DwgDat As Database = DwgSideDb.ReadDwg(DwgFil)
             DwgDat.SaveAs(TmpFil, DwgVer)
         End Using
         File.Replace(TmpFil, DwgFil, Path.ChangeExtension(DwgFil, ".bak"))

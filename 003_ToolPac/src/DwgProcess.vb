@@ -51,8 +51,7 @@ Public Class DwgProcess
                 If MsgTxt = "" Then
                     ' A drawing the job fails on keeps its file as it was, and the next one is tried.
                     Try
-                        Using DwgDat As New Database(False, True)
-                            DwgDat.ReadDwgFile(DwgFil, FileShare.ReadWrite, False, Nothing)
+                        Using DwgDat As Database = DwgSideDb.ReadDwg(DwgFil)
                             Dim ItmCnt As Integer
                             Using Trn As Transaction = DwgDat.TransactionManager.StartTransaction
                                 ItmCnt = RunJob(JobKey, DwgDat, Trn, DwgFil)

@@ -77,8 +77,7 @@ Public Module SupExtDrawing
             .Created = DwgDat.FilInf.CreationTime.ToString : .Modified = DwgDat.FilInf.LastWriteTime.ToString : .TotalEditingTime = ""
         End With
         Try
-            Using WrkDbs As New Database(False, True)
-                WrkDbs.ReadDwgFile(DwgFil, FileShare.ReadWrite, False, Nothing)
+            Using WrkDbs As Database = DwgSideDb.ReadDwg(DwgFil)
                 Dim SumBld As New DatabaseSummaryInfoBuilder(WrkDbs.SummaryInfo)
                 With DwgDat.SumInf
                     .Title = SumBld.Title : .Subject = SumBld.Subject : .Author = SumBld.Author : .Keywords = SumBld.Keywords
