@@ -589,11 +589,11 @@ Public Module AnnCmdUtils
             ' Assemble one-column list.  Must have either <cr> or <lf> alone to
             ' separate entries to force Excel to paste with one entry per cell.
             Dim TempStrings As New System.Text.StringBuilder(10000)
-            ' AppendLine ends every entry with Environment.NewLine. HandlePaste drops LF and
+            ' Every entry ends with CR LF. HandlePaste drops LF and
             ' splits on CR, so a multi-line entry comes back as several lines gathered under the
             ' marker before it.
             For Each Line In AnnotationList
-                TempStrings.AppendLine(Line)
+                TempStrings.Append(Line & vbCrLf)
             Next
 
             ' Convert to string.
@@ -627,8 +627,8 @@ Public Module AnnCmdUtils
         Dim TempString = My.Computer.Clipboard.GetText
         ' LF is dropped and CR splits, so lines may end in CR LF or CR alone. A line ending in LF
         ' alone runs into the next one. For example, "*419*" CR LF "AB" becomes the two entries
-        ' "*419*" and "AB".
-        Dim TempStrings = TempString.Replace(vbLf, "")
+        ' "*419*" and "AB". The break ending the last entry adds no blank line to its text.
+        Dim TempStrings = TempString.Replace(vbLf, "").TrimEnd(CChar(vbCr))
         Dim TextStream As New List(Of String)(TempStrings.Split(CChar(vbCr)))
 
         ' Convert clipboard data (which may be multi-line MText) to a list of strings.

@@ -23,6 +23,7 @@ Public Class AppCommands
     ''' </summary>
     Shared KeyNot As PaletteSet = Nothing
     Shared FldCus As PaletteSet = Nothing
+    Shared AttEva As PaletteSet = Nothing
     Shared DwgStr As PaletteSet = Nothing
     Shared KeyPal As PaletteSet = Nothing
     Shared NumPal As PaletteSet = Nothing
@@ -966,13 +967,13 @@ Public Class AppCommands
     <CommandMethod("BlkAttEva")>
     Public Shared Sub BlkAttEva()
         If VersionValid() Then
-            If FldCus Is Nothing Then
-                FldCus = New PaletteSet("BlkAttEva", New Guid("04754E43-85A2-4e7e-A6B8-F51A4097A1D7"))
+            If AttEva Is Nothing Then
+                AttEva = New PaletteSet("BlkAttEva", New Guid("04754E43-85A2-4e7e-A6B8-F51A4097A1D7"))
                 Dim myControl As New AttEvaluation
-                FldCus.Add("BlkAttEva", myControl)
-                FldCus.MinimumSize = New Size(275, 75)
+                AttEva.Add("BlkAttEva", myControl)
+                AttEva.MinimumSize = New Size(275, 75)
             End If
-            FldCus.Visible = True
+            AttEva.Visible = True
         End If
     End Sub
 

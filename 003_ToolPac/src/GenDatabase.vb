@@ -43,6 +43,15 @@ Public Module GenDatabase
         Return TblLst
     End Function
 
+    ''' <summary>Writes a table to a file (which it replaces), handed to the helper as an XML schema and data pair.</summary>
+    Public Sub DbPutDataTable(ByVal DatTbl As DataTable, ByVal FilNam As String, ByVal TblNam As String)
+        Dim SchFil As String = Path.GetTempFileName, DatFil As String = Path.GetTempFileName
+        DatTbl.WriteXmlSchema(SchFil)
+        DatTbl.WriteXml(DatFil)
+        RunHelper("/PutDataTable", SchFil, DatFil, FilNam, TblNam)
+        File.Delete(SchFil) : File.Delete(DatFil)
+    End Sub
+
     ''' <summary>Runs the helper with quoted arguments and returns the lines it printed.</summary>
     Private Function RunHelper(ByVal ParamArray ArgLst() As String) As List(Of String)
         Dim HlpExe As String = Path.Combine(Path.GetDirectoryName(GetType(GenDatabase).Assembly.Location), "dsdbsjet.exe")

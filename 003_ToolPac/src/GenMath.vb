@@ -105,7 +105,7 @@ Public Module GenMath
     ''' BulB); a zero bulge is a straight line. Every crossing of the endless lines or full
     ''' circles is graded 1 when it lies on both segments, 2 on A only, 3 on B only and 4 on
     ''' neither; only the grades in ValInt are returned (Nothing means {1}). The Z of a point is
-    ''' interpolated along A.
+    ''' interpolated along B, the object crossed.
     ''' </summary>
     Public Function ObjIsectTwoX(ByVal A1 As PointX, ByVal A2 As PointX, ByVal BulA As Double, ByVal B1 As PointX, ByVal B2 As PointX, ByVal BulB As Double, ByVal ValInt As List(Of Integer)) As List(Of PointX)
         Dim OutLst As New List(Of PointX)
@@ -128,7 +128,7 @@ Public Module GenMath
             Dim OnA As Boolean = ParA >= -TolVal AndAlso ParA <= 1 + TolVal, OnB As Boolean = ParB >= -TolVal AndAlso ParB <= 1 + TolVal
             Dim GrdInt As Integer = If(OnA, If(OnB, 1, 2), If(OnB, 3, 4))
             If ValInt.Contains(GrdInt) Then
-                CndPnt.Z = A1.Z + (A2.Z - A1.Z) * ParA
+                CndPnt.Z = B1.Z + (B2.Z - B1.Z) * ParB
                 OutLst.Add(CndPnt)
             End If
         Next

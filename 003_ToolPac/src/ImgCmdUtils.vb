@@ -289,7 +289,7 @@ Public Module ImgCmdUtils
                         ' Get rid of transparent pixels
                         For RowCnt As Integer = 0 To RasHgt - 1
                             For ColCnt As Integer = 0 To RasWid - 1
-                                If RasLck.GetPixel(ColCnt, RowCnt) = Color.Transparent Then
+                                If RasLck.GetPixel(ColCnt, RowCnt).A = 0 Then
                                     RasLck.SetPixel(ColCnt, RowCnt, Color.White)
                                 End If
                             Next ColCnt

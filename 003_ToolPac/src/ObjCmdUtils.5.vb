@@ -7,7 +7,7 @@ Partial Public Module ObjCmdUtils
 
 
     ''' <summary>
-    ''' Repairs each selected object whose normal is not the zero vector. Simple types are reset to
+    ''' Repairs each selected object whose normal is not the Z axis. Simple types are reset to
     ''' Vector3d.ZAxis in place. The others collect Points, and any object that ends with Points is
     ''' replaced at the end of the loop. ObjCnt1 counts every object handled; ObjCnt2 counts only
     ''' those replaced by 3D polylines.
@@ -51,7 +51,7 @@ Partial Public Module ObjCmdUtils
 
                         Dim AVect As Vector3d = AArc.Normal
 
-                        If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                        If Not AVect.Equals(Vector3d.ZAxis) Then
 
                             AArc.UpgradeOpen()
 
@@ -88,7 +88,7 @@ Partial Public Module ObjCmdUtils
 
                             Dim AVect As Vector3d = ABRef.Normal
 
-                            If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                            If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                 ABRef.UpgradeOpen()
 
@@ -112,7 +112,7 @@ Partial Public Module ObjCmdUtils
 
                                 Dim AVect As Vector3d = ACirc.Normal
 
-                                If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                     ACirc.UpgradeOpen()
 
@@ -137,7 +137,7 @@ Partial Public Module ObjCmdUtils
 
                                     Dim AVect As Vector3d = ALine.Normal
 
-                                    If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                    If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                         ALine.UpgradeOpen()
 
@@ -148,9 +148,8 @@ Partial Public Module ObjCmdUtils
                                             ALine.StartPoint = StPnt
                                             ALine.EndPoint = EnPnt
                                         Else
-                                            ' Unlike the arc, this tolerance is a fixed 0.1 and
-                                            ' does not scale with the line.
-                                            Points = ExtCircularArc.Points(New CircularArc3d(ALine.StartPoint, SupExtLine.MidPoint(ALine), ALine.EndPoint), 0.1)
+                                            ' A straight line needs no points between its ends.
+                                            Points = New List(Of Point3d)
                                             Points.Insert(0, ALine.StartPoint)
                                             Points.Add(ALine.EndPoint)
                                         End If
@@ -169,7 +168,7 @@ Partial Public Module ObjCmdUtils
 
                                         Dim AVect As Vector3d = AVrtx.Normal
 
-                                        If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                        If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                             AVrtx.UpgradeOpen()
 
@@ -191,7 +190,7 @@ Partial Public Module ObjCmdUtils
 
                                             Dim AVect As Vector3d = Pline.Normal
 
-                                            If AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                            If AVect.Equals(Vector3d.ZAxis) Then
 
                                             Else
 
@@ -259,7 +258,7 @@ Partial Public Module ObjCmdUtils
 
                                                 Dim AVect As Vector3d = Pline2d.Normal
 
-                                                If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                                If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                                     'take note of actual X,Y,Z location
                                                     For Each VetxId As ObjectId In Pline2d
@@ -287,7 +286,7 @@ Partial Public Module ObjCmdUtils
 
                                                     Dim AVect As Vector3d = ASolid.Normal
 
-                                                    If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                                    If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                                         ASolid.UpgradeOpen()
 
@@ -316,7 +315,7 @@ Partial Public Module ObjCmdUtils
 
                                                         Dim AVect As Vector3d = AText.Normal
 
-                                                        If Not AVect.Equals(New Vector3d(0, 0, 0)) Then
+                                                        If Not AVect.Equals(Vector3d.ZAxis) Then
 
                                                             AText.UpgradeOpen()
 

@@ -162,9 +162,8 @@ Partial Public Module ObjCmdUtils
             Case "Erase"
                 If System.Windows.Forms.Clipboard.ContainsText = False Then Exit Sub
                 Dim sBuf As String = System.Windows.Forms.Clipboard.GetText
-                ' The text is split on carriage returns only, so every piece after the first still
-                ' starts with a line feed.
-                Dim oSrc As New List(Of String)(sBuf.Split(ControlChars.Cr))
+                ' The text is split on carriage returns and line feeds, whichever ends the lines.
+                Dim oSrc As New List(Of String)(sBuf.Split(ControlChars.Cr, ControlChars.Lf))
                 If oSrc.Count <= 0 Then Exit Sub
                 Using Tr As Transaction = ActDbs.TransactionManager.StartTransaction
                     For Each sStr As String In oSrc
@@ -182,7 +181,7 @@ Partial Public Module ObjCmdUtils
                 Dim pSo As New PromptStringOptions(vbCrLf & "DS> Enter Handle:")
                 Dim pSr As PromptResult = ActEdt.GetString(pSo)
                 If pSr.Status <> PromptStatus.OK Then Exit Sub
-                Dim iHand As Integer = pSr.StringResult.ToInteger
+                Dim iHand As String = pSr.StringResult
                 Using Tr As Transaction = ActDbs.TransactionManager.StartTransaction
                     Dim oId As ObjectId = ObjMix2Oid(iHand)
                     Dim oEnt As Entity = oId.GetObject(OpenMode.ForWrite)
@@ -194,7 +193,7 @@ Partial Public Module ObjCmdUtils
                 Dim pSr As PromptResult = ActEdt.GetString(pSo)
                 If pSr.Status <> PromptStatus.OK Then Exit Sub
                 Call EchoString(ActEdt, vbCr, True)
-                Dim iHand As Integer = pSr.StringResult.ToInteger
+                Dim iHand As String = pSr.StringResult
                 Using Tr As Transaction = ActDbs.TransactionManager.StartTransaction
 
                     Dim oId As ObjectId = ObjMix2Oid(iHand)
@@ -233,7 +232,7 @@ Partial Public Module ObjCmdUtils
                 Dim pSo As New PromptStringOptions(vbCrLf & "DS> Enter Handles:")
                 Dim pSr As PromptResult = ActEdt.GetString(pSo)
                 If pSr.Status <> PromptStatus.OK Then Exit Sub
-                Dim iHand As Integer = pSr.StringResult.ToInteger
+                Dim iHand As String = pSr.StringResult
                 Using Tr As Transaction = ActDbs.TransactionManager.StartTransaction
                     Dim oId As ObjectId = ObjMix2Oid(iHand)
                     If oId.IsValid = True Then

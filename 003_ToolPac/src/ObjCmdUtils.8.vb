@@ -56,7 +56,7 @@ Partial Public Module ObjCmdUtils
         'Selection Filter for curve-based entities
         Dim oTy As New List(Of TypedValue)
         ' The filter limits the selection to curve-type objects by DXF name.
-        oTy.Add(New TypedValue(DxfCode.Start, "ARC,LINE,MLINE,POLYLINE,LWPOLYLINE,SPLINE"))
+        oTy.Add(New TypedValue(DxfCode.Start, "ARC,LINE,POLYLINE,LWPOLYLINE,SPLINE"))
         Dim oSF As New SelectionFilter(oTy.ToArray())
 
         Dim oPr As PromptSelectionResult = ActEdt.GetSelection(oSF)

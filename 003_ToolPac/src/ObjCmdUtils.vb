@@ -195,7 +195,7 @@ Partial Public Module ObjCmdUtils
                                 Dim pntNow As Point3d = SupExtExtents3d.UpperLeft(extTar, False)
 
                                 'Sort Up Left Corners
-                                Dim dicMINY As New SortedDictionary(Of Double, ObjectId)
+                                Dim dicMINY As New SortedDictionary(Of Double, ObjectId)(Comparer(Of Double).Create(Function(a, b) If(a < b, -1, 1)))
                                 For Each objNow As ObjectId In pSelRes.Value.GetObjectIds()
                                     Dim entNow As Entity = objNow.GetObject(OpenMode.ForRead)
                                     Dim dblDist As Double = pntNow.Y - SupExtExtents3d.UpperLeft(entNow.GeometricExtents, False).Y

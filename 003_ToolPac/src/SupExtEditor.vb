@@ -365,12 +365,12 @@ Public Module SupExtEditor
 
     ''' <summary>Hides a form while the user works in the drawing; a modal one stays open, only unseen.</summary>
     Public Sub FormHide(ByVal Edt As Editor, ByVal WrkFrm As Form, ByVal UpdScr As Boolean)
-        If WrkFrm.Modal Then WrkFrm.Opacity = 0 : WrkFrm.Enabled = False Else WrkFrm.Hide()
+        If WrkFrm.Modal Then WrkFrm.Opacity = 0 Else WrkFrm.Hide()
         If UpdScr Then Edt.UpdateScreen()
     End Sub
 
     Public Sub FormShow(ByVal Edt As Editor, ByVal WrkFrm As Form, ByVal UpdScr As Boolean)
-        If WrkFrm.Modal Then WrkFrm.Enabled = True : WrkFrm.Opacity = 1 Else WrkFrm.Show()
+        If WrkFrm.Modal Then WrkFrm.Opacity = 1 Else WrkFrm.Show()
         WrkFrm.Activate()
         If UpdScr Then Edt.UpdateScreen()
     End Sub

@@ -15,6 +15,9 @@ Public Module Plugin
 
     ' A new drawing for the test, no saved settings, no dialog answers.
     Public Sub Fresh()
+        ' What the last test left is finalized now, not all at once when the runner unloads the tests (which Mono times out).
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         Registry.CurrentUser.DeleteSubKeyTree("Software\ToolPac", False)
         If Directory.Exists(Path.Combine(Bin, "Data")) Then Directory.Delete(Path.Combine(Bin, "Data"), True)
         Dim unused = Loaded.Value

@@ -88,7 +88,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                 {"LUNITS", 2S}, {"LUPREC", 4S}, {"AUNITS", 0S}, {"AUPREC", 0S}, {"ANGBASE", 0.0},
                 {"ANGDIR", 0S}, {"DIMSCALE", 1.0}, {"TEXTSIZE", 2.5}, {"TEXTSTYLE", "Standard"}, {"FILLETRAD", 0.0}, {"VIEWTWIST", 0.0},
                 {"ORTHOMODE", 0S}, {"SNAPMODE", 0S}, {"GRIDMODE", 0S}, {"GRIDUNIT", New Point2d(10, 10)}, {"DRAWORDERCTL", 3S},
-                {"CECOLOR", "BYLAYER"}, {"LASTPOINT", Point3d.Origin}, {"INSUNITS", 4S}}
+                {"CECOLOR", "BYLAYER"}, {"LASTPOINT", Point3d.Origin}, {"INSUNITS", 4S},
+                {"HPNAME", "ANSI31"}, {"HPSCALE", 1.0}, {"HPANG", 0.0}}
         End Function
 
         Private Shared Function InvalidInput(name As String) As System.Exception

@@ -273,7 +273,7 @@ Namespace Autodesk.AutoCAD.EditorInput
     Public Class PromptStringOptions
         Inherits PromptOptions
         Private _default As String = ""
-        Friend UseDefaultValue As Boolean
+        Public Property UseDefaultValue As Boolean
         Public Property AllowSpaces As Boolean
 
         Public Sub New(message As String)

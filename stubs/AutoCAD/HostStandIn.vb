@@ -4,6 +4,7 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Host")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ToolPac.Tests")>
 
 Namespace Autodesk.AutoCAD.ApplicationServices
 

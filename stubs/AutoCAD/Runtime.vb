@@ -180,7 +180,8 @@ Namespace Autodesk.AutoCAD.Runtime
 
         Private Sub New(t As Type)
             Type = t
-            _name = "AcDb" & t.Name
+            ' The host's own class names where they differ from the .NET type's.
+            _name = If(t.Name = "DBText", "AcDbText", If(t.Name = "AttributeReference", "AcDbAttribute", "AcDb" & t.Name))
             Dim d As String = Nothing
             If Not DxfNames.TryGetValue(t.Name, d) Then d = t.Name.ToUpperInvariant()
             _dxf = d

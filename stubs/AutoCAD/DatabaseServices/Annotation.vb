@@ -410,6 +410,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
+        ' The background mask: on or off, in the drawing's background colour, its border as a factor of the text height.
+        Public Property BackgroundFill As Boolean
+        Public Property UseBackgroundColor As Boolean
+        Public Property BackgroundScaleFactor As Double = 1.5
+
         Private Function Lines() As String()
             Return Text.Split({vbCrLf}, StringSplitOptions.None)
         End Function
@@ -678,17 +683,21 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
 
         ' A copy of the leader's text; assign it back to change the leader.
+        Private _textMask, _textMaskBkg As Boolean, _textMaskFac As Double = 1.5
+
         Public Property MText As MText
             Get
                 Dim m As New MText()
                 m.SetPropertiesFrom(Me)
                 m._contents = _text : m._location = _textLocation : m._direction = _textDirection
                 m._textHeight = _textHeight : m._width = _textWidth : m._attachment = _textAttachment : m._styleId = _textStyleId
+                m.BackgroundFill = _textMask : m.UseBackgroundColor = _textMaskBkg : m.BackgroundScaleFactor = _textMaskFac
                 Return m
             End Get
             Set(value As MText)
                 _text = value.Contents : _textLocation = value._location : _textDirection = value._direction
                 _textHeight = value._textHeight : _textWidth = value._width : _textAttachment = value._attachment : _textStyleId = value._styleId
+                _textMask = value.BackgroundFill : _textMaskBkg = value.UseBackgroundColor : _textMaskFac = value.BackgroundScaleFactor
                 _contentType = ContentType.MTextContent
             End Set
         End Property
@@ -753,8 +762,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _annotation As ObjectId
         Friend _normal As Vector3d = Vector3d.ZAxis
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        Public Function AppendVertex(pt As Point3d) As Boolean
+            _vertices.Add(pt)
+            Return True
+        End Function
+
+        Public ReadOnly Property NumVertices As Integer
+            Get
+                Return _vertices.Count
+            End Get
+        End Property
+
+        Public Function VertexAt(index As Integer) As Point3d
+            Return _vertices(index)
+        End Function
 
         Public Property Annotation As ObjectId
             Get
@@ -1067,6 +1091,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each p In body.Substring(close + 1).TrimStart("."c).Split("."c)
                 If p = "" Then Continue For
                 Dim pi As Reflection.PropertyInfo = target.GetType().GetProperty(p, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+                ' An MText's TextString (the host's own property name) is its plain text.
+                If pi Is Nothing AndAlso TypeOf target Is MText AndAlso p.Equals("TextString", StringComparison.OrdinalIgnoreCase) Then pi = GetType(MText).GetProperty("Text")
                 If pi Is Nothing Then Return Nothing
                 target = pi.GetValue(target, Nothing)
                 If target Is Nothing Then Return Nothing

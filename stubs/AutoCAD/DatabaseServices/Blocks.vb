@@ -44,6 +44,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return _entities.Where(Function(id) Not id.IsErased).ToList().GetEnumerator()
         End Function
 
+        ' The entities, erased ones included.
+        Public ReadOnly Property IncludingErased As IEnumerable
+            Get
+                Return _entities.ToList()
+            End Get
+        End Property
+
         Public Function GetBlockReferenceIds(directOnly As Boolean, forceValidity As Boolean) As ObjectIdCollection
             Dim c As New ObjectIdCollection()
             If _db Is Nothing Then Return c
@@ -63,6 +70,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
+        ' The base point: the block's point that lands on an insert's position.
+        Public Property Origin As Point3d
+            Get
+                Return _origin
+            End Get
+            Set(value As Point3d)
+                _origin = value
+            End Set
+        End Property
+
         Public ReadOnly Property DrawOrderTableId As ObjectId
             Get
                 If (_drawOrderTableId.IsNull OrElse _drawOrderTableId.IsErased) AndAlso _db IsNot Nothing Then
@@ -71,6 +88,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     _drawOrderTableId = _db.AddObject(t, ObjectId)
                 End If
                 Return _drawOrderTableId
+            End Get
+        End Property
+
+        ' Dynamic: the definition holds the host's dynamic-block data in its extension dictionary.
+        Public ReadOnly Property IsDynamicBlock As Boolean
+            Get
+                Dim ext = TryCast(_extDictId.Target, DBDictionary)
+                Return ext IsNot Nothing AndAlso Not ext._erased AndAlso ext.Contains("ACAD_ENHANCEDBLOCK")
             End Get
         End Property
 
@@ -207,6 +232,50 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Get
                 Dim b = TryCast(_blockId.Target, BlockTableRecord)
                 Return If(b Is Nothing, "", b.Name)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsDynamicBlock As Boolean
+            Get
+                Dim b = TryCast(_blockId.Target, BlockTableRecord)
+                Return b IsNot Nothing AndAlso b.IsDynamicBlock
+            End Get
+        End Property
+
+        Public ReadOnly Property DynamicBlockTableRecord As ObjectId
+            Get
+                Return _blockId
+            End Get
+        End Property
+
+        ' Points the reference at a new static block: a copy of its dynamic block's entities.
+        Public Sub ConvertToStaticBlock(newBlockName As String)
+            If Not IsDynamicBlock Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eNotApplicable")
+            Dim src = DirectCast(_blockId.Target, BlockTableRecord)
+            Dim rec As New BlockTableRecord With {.Name = newBlockName}
+            rec._origin = src._origin
+            DirectCast(_db.BlockTableId.Target, BlockTable).Add(rec)
+            Dim dyn = DynamicBlockReferencePropertyCollection
+            For Each e In src.Entities().Where(Function(x) dyn.All(Function(p) p.Shows(x.Handle.Value.ToString("X"))))
+                rec.AppendEntity(DirectCast(e.Clone(), Entity))
+            Next
+            Geo.Touch(Me)
+            _blockId = rec.ObjectId
+        End Sub
+
+        ' The state each visibility parameter of the dynamic block shows here (by parameter name).
+        Friend _dynValues As New Dictionary(Of String, String)
+
+        ' The dynamic block's visibility parameters, as this reference shows them.
+        Public ReadOnly Property DynamicBlockReferencePropertyCollection As DynamicBlockReferencePropertyCollection
+            Get
+                Dim c As New DynamicBlockReferencePropertyCollection()
+                If Not IsDynamicBlock Then Return c
+                Dim ext = DirectCast(DirectCast(_blockId.Target, BlockTableRecord)._extDictId.Target, DBDictionary)
+                For Each p As DBDictionaryEntry In DirectCast(ext.Lookup("ACAD_ENHANCEDBLOCK").Target, DBDictionary)
+                    If TypeOf p.Value.Target Is DBDictionary Then c.Add(New DynamicBlockReferenceProperty(Me, p.Key, DirectCast(p.Value.Target, DBDictionary)))
+                Next
+                Return c
             End Get
         End Property
 
@@ -374,6 +443,46 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
     End Class
 
+    ' A visibility parameter of a dynamic block as a reference shows it. In the definition's ACAD_ENHANCEDBLOCK
+    ' dictionary each parameter is a dictionary of its states, each state a dictionary keyed by the hex handles of the
+    ' entities it shows; an entity no state lists always shows.
+    Public Class DynamicBlockReferenceProperty
+        Private ReadOnly _ref As BlockReference
+        Private ReadOnly _states As DBDictionary
+
+        Friend Sub New(ref As BlockReference, name As String, states As DBDictionary)
+            _ref = ref : PropertyName = name : _states = states
+        End Sub
+
+        Public ReadOnly Property PropertyName As String
+
+        Public Function GetAllowedValues() As Object()
+            Return _states.Cast(Of DBDictionaryEntry).Select(Function(s) CObj(s.Key)).ToArray()
+        End Function
+
+        ' The state shown: the one set, else the first.
+        Public Property Value As Object
+            Get
+                Dim v As String = Nothing
+                Return If(_ref._dynValues.TryGetValue(PropertyName, v), v, GetAllowedValues().FirstOrDefault())
+            End Get
+            Set(value As Object)
+                If Not GetAllowedValues().Contains(CStr(value)) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eInvalidInput")
+                Geo.Touch(_ref)
+                _ref._dynValues(PropertyName) = CStr(value)
+            End Set
+        End Property
+
+        Friend Function Shows(handle As String) As Boolean
+            Dim hit = _states.Cast(Of DBDictionaryEntry).Where(Function(s) DirectCast(s.Value.Target, DBDictionary).Contains(handle)).Select(Function(s) s.Key).ToList()
+            Return hit.Count = 0 OrElse hit.Contains(CStr(Value))
+        End Function
+    End Class
+
+    Public Class DynamicBlockReferencePropertyCollection
+        Inherits List(Of DynamicBlockReferenceProperty)
+    End Class
+
     Public Class AttributeDefinition
         Inherits DBText
         Friend _tag As String = ""
@@ -388,6 +497,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(value As String)
                 _tag = If(value, "").ToUpperInvariant()
+            End Set
+        End Property
+
+        Public Property Prompt As String
+            Get
+                Return _prompt
+            End Get
+            Set(value As String)
+                _prompt = If(value, "")
             End Set
         End Property
     End Class
@@ -476,14 +594,49 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return _value
             End Get
         End Property
+
+        Public Shared Widening Operator CType(e As DBDictionaryEntry) As DictionaryEntry
+            Return New DictionaryEntry(e.Key, e.Value)
+        End Operator
     End Structure
+
+    Public Class DbDictionaryEnumerator
+        Implements IEnumerator
+        Private ReadOnly _items As List(Of DBDictionaryEntry)
+        Private _pos As Integer = -1
+
+        Friend Sub New(items As List(Of DBDictionaryEntry))
+            _items = items
+        End Sub
+
+        Public ReadOnly Property Current As DBDictionaryEntry
+            Get
+                Return _items(_pos)
+            End Get
+        End Property
+
+        Private ReadOnly Property IEnumerator_Current As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            _pos += 1
+            Return _pos < _items.Count
+        End Function
+
+        Public Sub Reset() Implements IEnumerator.Reset
+            _pos = -1
+        End Sub
+    End Class
 
     Public Class DBDictionary
         Inherits DBObject
         Implements IEnumerable
         Friend Entries As New List(Of DictItem)
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
 
         Private Function Live() As List(Of DictItem)
@@ -544,8 +697,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return id
         End Function
 
-        Private Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Live().Select(Function(e) New DBDictionaryEntry(e.Key, e.Id)).ToList().GetEnumerator()
+        ' Typed entries for For Each; each also widens to a DictionaryEntry (key, ObjectId).
+        Public Function GetEnumerator() As DbDictionaryEnumerator
+            Return New DbDictionaryEnumerator(Live().Select(Function(e) New DBDictionaryEntry(e.Key, e.Id)).ToList())
+        End Function
+
+        Private Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
         End Function
 
         Public Overrides Sub [Erase]()

@@ -334,6 +334,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        Public Sub CreateExtensionDictionary()
+            Geo.Touch(Me)
+            EnsureExtensionDictionary()
+        End Sub
+
         ' Creates the extension dictionary if missing (the object must be in a database).
         Friend Function EnsureExtensionDictionary() As DBDictionary
             Dim d As DBDictionary = TryCast(_extDictId.Target, DBDictionary)
@@ -384,6 +389,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Sub Unerase()
             _erased = False
+        End Sub
+
+        Public Sub [Erase](erasing As Boolean)
+            If erasing Then [Erase]() Else Unerase()
         End Sub
 
         Public Sub UpgradeOpen()

@@ -755,6 +755,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        Public ReadOnly Property LayoutDictionaryId As ObjectId
+            Get
+                Return CType(_nodId.Target, DBDictionary).GetAt("ACAD_LAYOUT")
+            End Get
+        End Property
+
         Public ReadOnly Property GroupDictionaryId As ObjectId
             Get
                 Dim nod = TryCast(_nodId.Target, DBDictionary)
@@ -798,6 +804,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _celtscale = value
             End Set
         End Property
+
+        ' The global linetype scale (LTSCALE).
+        Public Property Ltscale As Double = 1
 
         Public Property Celweight As LineWeight
             Get
@@ -1087,6 +1096,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 f.SetValue(c, If(r Is Nothing, ObjectId.Null, CloneRecord(r, False)))
             Next
             Return c
+        End Function
+
+        ' A copy of the whole drawing in a new database.
+        Public Function Wblock() As Database
+            Return Copy()
         End Function
 
         ' A new database whose model space holds the block's entities (moved so the block's base point is the origin).

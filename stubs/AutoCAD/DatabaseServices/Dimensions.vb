@@ -40,6 +40,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        ' The name of the dimension's style, "" when it has none.
+        Public ReadOnly Property DimensionStyleName As String
+            Get
+                Dim rec = TryCast(_styleId.Target, SymbolTableRecord)
+                Return If(rec Is Nothing, "", rec.Name)
+            End Get
+        End Property
+
         ' The measured value (a length, or an angle in radians).
         Friend MustOverride ReadOnly Property Measurement As Double
 
@@ -281,6 +289,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(value As Point3d)
                 _dimLine = value
+            End Set
+        End Property
+
+        Public Property Rotation As Double
+            Get
+                Return _rotation
+            End Get
+            Set(value As Double)
+                _rotation = value
             End Set
         End Property
 

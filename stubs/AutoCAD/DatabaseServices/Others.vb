@@ -56,6 +56,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Enum
 
     Public Enum HatchLoopTypes
+        [Default] = 0
         Outermost = 16
     End Enum
 
@@ -71,13 +72,25 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _name As String = ""
         Friend _description As String = ""
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
 
-        Public ReadOnly Property Name As String
+        Public Property Name As String
             Get
                 Return _name
             End Get
+            Set(value As String)
+                _name = value
+            End Set
+        End Property
+
+        Public Property Description As String
+            Get
+                Return _description
+            End Get
+            Set(value As String)
+                _description = value
+            End Set
         End Property
     End Class
 
@@ -98,6 +111,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub Add(name As String, description As String)
             _items.Add(New HyperLink With {._name = name, ._description = description})
         End Sub
+
+        Public Sub Add(value As HyperLink)
+            _items.Add(value)
+        End Sub
+
+        Public Sub RemoveAt(index As Integer)
+            _items.RemoveAt(index)
+        End Sub
+
+        Default Public ReadOnly Property Item(index As Integer) As HyperLink
+            Get
+                Return _items(index)
+            End Get
+        End Property
 
         Private Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _items.GetEnumerator()
@@ -142,6 +169,32 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return KeyInOwner(Me)
             End Get
         End Property
+
+        Public Function GetAllEntityIds() As ObjectId()
+            Return _entities.ToArray
+        End Function
+
+        Public Sub Remove(id As ObjectId)
+            _entities.Remove(id)
+        End Sub
+
+        Public Property Description As String
+            Get
+                Return _description
+            End Get
+            Set(value As String)
+                _description = If(value, "")
+            End Set
+        End Property
+
+        Public Property Selectable As Boolean
+            Get
+                Return _selectable
+            End Get
+            Set(value As Boolean)
+                _selectable = value
+            End Set
+        End Property
     End Class
 
     Public Class Layout
@@ -157,6 +210,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New(name As String, blockId As ObjectId, tabOrder As Integer)
             _layoutName = name : _blockTableRecordId = blockId : _tabOrder = tabOrder
         End Sub
+
+        Public ReadOnly Property BlockTableRecordId As ObjectId
+            Get
+                Return _blockTableRecordId
+            End Get
+        End Property
+
+        Public ReadOnly Property TabOrder As Integer
+            Get
+                Return _tabOrder
+            End Get
+        End Property
 
         Public Property LayoutName As String
             Get
@@ -208,6 +273,57 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub RaiseLayoutSwitched(name As String)
             RaiseEvent LayoutSwitched(Me, New LayoutEventArgs(name))
         End Sub
+
+        ' The layout dictionary of the active drawing.
+        Private Shared Function Layouts() As DBDictionary
+            Dim db = ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database
+            Return CType(CType(db.NamedObjectsDictionaryId.Target, DBDictionary).GetAt("ACAD_LAYOUT").Target, DBDictionary)
+        End Function
+
+        ' The name of the current layout (CTAB); setting it switches layouts.
+        Public Property CurrentLayout As String
+            Get
+                Return CStr(ApplicationServices.Application.GetSystemVariable("CTAB"))
+            End Get
+            Set(value As String)
+                ApplicationServices.Application.SetSystemVariable("CTAB", value)
+            End Set
+        End Property
+
+        ' A new paper layout, last in tab order, with its own paper space block.
+        Public Function CreateLayout(newLayoutName As String) As ObjectId
+            Dim d = Layouts(), bt = d._db.TableOf(Of BlockTableRecord)()
+            If d.Contains(newLayoutName) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.DuplicateKey, ErrorStatus), "eDuplicateKey")
+            Dim n = 0
+            While bt.Has("*Paper_Space" & n) : n += 1 : End While
+            Dim btr As New BlockTableRecord() With {.Name = "*Paper_Space" & n}
+            bt.Add(btr)
+            Dim tab = d.Cast(Of DBDictionaryEntry).Max(Function(e) CType(e.Value.Target, Layout)._tabOrder) + 1
+            btr._layoutId = d.SetAt(newLayoutName, New Layout(newLayoutName, btr.ObjectId, tab))
+            Return btr._layoutId
+        End Function
+
+        Public Sub RenameLayout(oldName As String, newName As String)
+            Dim d = Layouts(), lay = CType(d.GetAt(oldName).Target, Layout)
+            If d.Contains(newName) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.DuplicateKey, ErrorStatus), "eDuplicateKey")
+            lay.LayoutName = newName
+            d.Remove(oldName) : d.SetAt(newName, lay)
+        End Sub
+
+        ' Removes a paper layout and its space; the last one is only emptied and named Layout1 again, as the host does.
+        Public Sub DeleteLayout(layoutName As String)
+            Dim d = Layouts(), lay = CType(d.GetAt(layoutName).Target, Layout)
+            If lay._layoutName.Equals("Model", StringComparison.OrdinalIgnoreCase) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.NotApplicable, ErrorStatus), "eNotApplicable")
+            Dim btr = CType(lay._blockTableRecordId.Target, BlockTableRecord)
+            If d._db.CurrentSpaceId = btr.ObjectId Then CurrentLayout = "Model"
+            d.Remove(layoutName)
+            If d.Cast(Of DBDictionaryEntry).Count > 1 Then
+                Geo.Touch(lay) : lay.Erase() : Geo.Touch(btr) : btr.Erase()
+            Else
+                For Each e In btr.Entities() : Geo.Touch(e) : e.Erase() : Next
+                lay._layoutName = "Layout1" : d.SetAt("Layout1", lay)
+            End If
+        End Sub
     End Class
 
     ' The drawing order of a block's entities; entities not listed come after, in the block's own order.
@@ -238,6 +354,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub MoveToBottom(objectIds As ObjectIdCollection)
             Move(objectIds, False)
         End Sub
+
+        ' Every entity of the block from bottom to top (the mask, which entity kinds SORTENTS covers, changes nothing here).
+        Public Function GetFullDrawOrder(honorSortentsMask As Byte) As ObjectIdCollection
+            Return New ObjectIdCollection(FullOrder().ToArray())
+        End Function
 
         ' The entities of the owning block from bottom to top.
         Friend Function FullOrder() As List(Of ObjectId)
@@ -375,6 +496,29 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _pattern = patName
         End Sub
 
+        Public ReadOnly Property PatternName As String
+            Get
+                Return _pattern
+            End Get
+        End Property
+
+        Public Property PatternAngle As Double
+
+        ' The stand-in draws no pattern lines, so there is nothing to work out.
+        Public Sub EvaluateHatch(underEstimateNumLines As Boolean)
+        End Sub
+
+        Public ReadOnly Property NumberOfLoops As Integer
+            Get
+                Return _loops.Count
+            End Get
+        End Property
+
+        ' A loop as the stand-in keeps it: its points as straight polyline vertices.
+        Public Function GetLoopAt(loopIndex As Integer) As HatchLoop
+            Return New HatchLoop(_loops(loopIndex).Select(Function(p) New BulgeVertex(New Point2d(p.X, p.Y), 0)))
+        End Function
+
         Public Property PatternScale As Double
             Get
                 Return _patternScale
@@ -432,6 +576,32 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _normal = _normal.GetNormal()
             If _loops.Count > 0 AndAlso _loops(0).Count > 0 Then _elevation = _loops(0)(0).GetAsVector().DotProduct(_normal)
         End Sub
+    End Class
+
+    Public Class HatchLoop
+        Friend Sub New(vertices As IEnumerable(Of BulgeVertex))
+            Polyline = New BulgeVertexCollection(vertices)
+        End Sub
+
+        Public ReadOnly Property IsPolyline As Boolean = True
+        Public ReadOnly Property Polyline As BulgeVertexCollection
+    End Class
+
+    Public Class BulgeVertexCollection
+        Inherits System.Collections.ObjectModel.Collection(Of BulgeVertex)
+
+        Friend Sub New(vertices As IEnumerable(Of BulgeVertex))
+            MyBase.New(vertices.ToList())
+        End Sub
+    End Class
+
+    Public Class BulgeVertex
+        Public Sub New(vertex As Point2d, bulge As Double)
+            Me.Vertex = vertex : Me.Bulge = bulge
+        End Sub
+
+        Public Property Vertex As Point2d
+        Public Property Bulge As Double
     End Class
 
     ' A wipeout: a polygon frame that masks what lies under it.
@@ -550,8 +720,58 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend _clipOn As Boolean
         Friend _number As Integer
 
-        Friend Sub New()
+        Public Sub New()
         End Sub
+
+        ' The centre, width and height of the viewport on the sheet.
+        Public Property CenterPoint As Point3d
+            Get
+                Return _center
+            End Get
+            Set(value As Point3d)
+                _center = value
+            End Set
+        End Property
+
+        Public Property Width As Double
+            Get
+                Return _width
+            End Get
+            Set(value As Double)
+                _width = value
+            End Set
+        End Property
+
+        Public Property Height As Double
+            Get
+                Return _height
+            End Get
+            Set(value As Double)
+                _height = value
+            End Set
+        End Property
+
+        Public Property [On] As Boolean
+        Friend _frozen As New List(Of ObjectId)
+
+        ' Layers frozen in this viewport only.
+        Public Sub FreezeLayersInViewport(layerIds As IEnumerator)
+            While layerIds.MoveNext()
+                If Not _frozen.Contains(CType(layerIds.Current, ObjectId)) Then _frozen.Add(CType(layerIds.Current, ObjectId))
+            End While
+        End Sub
+
+        Public Sub ThawLayersInViewport(layerIds As IEnumerator)
+            While layerIds.MoveNext()
+                _frozen.Remove(CType(layerIds.Current, ObjectId))
+            End While
+        End Sub
+
+        Public Function IsLayerFrozenInViewport(layerId As ObjectId) As Boolean
+            Return _frozen.Contains(layerId)
+        End Function
+        Public Property ViewCenter As Point2d
+        Public Property ViewHeight As Double = 10
 
         Public Property Locked As Boolean
             Get
@@ -1394,12 +1614,67 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub New()
         End Sub
 
+        ' Writes the solid's triangles as an STL file (ASCII only in the stand-in).
+        Public Sub StlOut(fileName As String, asciiFormat As Boolean)
+            If Not asciiFormat Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.NotApplicable, ErrorStatus), "eNotApplicable")
+            Dim ci = Globalization.CultureInfo.InvariantCulture
+            Dim sb As New Text.StringBuilder("solid stand-in" & vbLf)
+            For Each t In _mesh.Triangles()
+                Dim n As Vector3d = t(0).GetVectorTo(t(1)).CrossProduct(t(0).GetVectorTo(t(2)))
+                If n.Length > 0 Then n = n.GetNormal()
+                sb.AppendFormat(ci, " facet normal {0} {1} {2}" & vbLf & "  outer loop" & vbLf, n.X, n.Y, n.Z)
+                For Each p In t
+                    sb.AppendFormat(ci, "   vertex {0:R} {1:R} {2:R}" & vbLf, p.X, p.Y, p.Z)
+                Next
+                sb.Append("  endloop" & vbLf & " endfacet" & vbLf)
+            Next
+            IO.File.WriteAllText(fileName, sb.Append("endsolid stand-in" & vbLf).ToString())
+        End Sub
+
         ' Extrudes the region's outer loop by height along its normal; the taper angle must be 0.
         Public Sub Extrude(region As Region, height As Double, taperAngle As Double)
             If region Is Nothing OrElse region._loops.Count = 0 OrElse height = 0 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
             If taperAngle <> 0 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.NotApplicable, ErrorStatus), "eNotApplicable")
             Dim outer As List(Of Point3d) = region._loops.OrderByDescending(Function(l) Poly.Area(l)).First()
             _mesh = MeshData.Prism(outer, region._normal.MultiplyBy(height))
+        End Sub
+
+        ' Sweeps the region's outer loop from where it lies along the path's course (arcs as chords),
+        ' turned at each path point as the path's direction turns from its start; the taper angle must be 0.
+        Public Sub ExtrudeAlongPath(region As Region, path As Curve, taperAngle As Double)
+            If region Is Nothing OrElse region._loops.Count = 0 OrElse path Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
+            If taperAngle <> 0 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.NotApplicable, ErrorStatus), "eNotApplicable")
+            Dim sta As List(Of Point3d) = Poly.Tessellate(path.GetSegments())
+            If path.Closed Then sta.Add(sta(0))
+            If sta.Count < 2 Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidInput, ErrorStatus), "eInvalidInput")
+            Dim dirs As New List(Of Vector3d)
+            For k As Integer = 0 To sta.Count - 1
+                dirs.Add(sta(Math.Max(k - 1, 0)).GetVectorTo(sta(Math.Min(k + 1, sta.Count - 1))).GetNormal())
+            Next
+            Dim prf As New List(Of Point3d)(region._loops.OrderByDescending(Function(l) Poly.Area(l)).First())
+            If Poly.NormalOf(prf).DotProduct(dirs(0)) < 0 Then prf.Reverse()
+            Dim ctr As New Point3d(prf.Average(Function(p) p.X), prf.Average(Function(p) p.Y), prf.Average(Function(p) p.Z))
+            Dim m As New MeshData()
+            For k As Integer = 0 To sta.Count - 1
+                Dim ax As Vector3d = dirs(0).CrossProduct(dirs(k))
+                Dim xf As Matrix3d = Matrix3d.Displacement(sta(0).GetVectorTo(sta(k)))
+                If ax.Length > 0.000000001 Then xf = xf.PostMultiplyBy(Matrix3d.Rotation(Math.Acos(Math.Max(-1, Math.Min(1, dirs(0).DotProduct(dirs(k))))), ax, ctr))
+                For Each p In prf
+                    m.Vertices.Add(p.TransformBy(xf))
+                Next
+            Next
+            Dim n As Integer = prf.Count, off As Integer = n * (sta.Count - 1)
+            For Each t In Poly.Triangulate(prf, dirs(0))
+                m.Faces.Add({t(2), t(1), t(0)})
+                m.Faces.Add({t(0) + off, t(1) + off, t(2) + off})
+            Next
+            For r As Integer = 0 To sta.Count - 2
+                For i As Integer = 0 To n - 1
+                    Dim j As Integer = (i + 1) Mod n
+                    m.Faces.Add({i + r * n, j + r * n, j + (r + 1) * n, i + (r + 1) * n})
+                Next
+            Next
+            _mesh = m
         End Sub
 
         ' Surface area.
@@ -1823,6 +2098,27 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return _t._rowHeights.Count
             End Get
         End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As Row
+            Get
+                Return New Row(_t._rowHeights(index))
+            End Get
+        End Property
+    End Class
+
+    ' A table row or column as read: its height or width.
+    Public Class Row
+        Public ReadOnly Property Height As Double
+        Friend Sub New(height As Double)
+            Me.Height = height
+        End Sub
+    End Class
+
+    Public Class Column
+        Public ReadOnly Property Width As Double
+        Friend Sub New(width As Double)
+            Me.Width = width
+        End Sub
     End Class
 
     Public Class ColumnsCollection
@@ -1837,14 +2133,31 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return _t._colWidths.Count
             End Get
         End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As Column
+            Get
+                Return New Column(_t._colWidths(index))
+            End Get
+        End Property
     End Class
 
     Public Class CellRange
         Private ReadOnly _t As Table
+        Public ReadOnly Property TopRow As Integer
+        Public ReadOnly Property LeftColumn As Integer
+        Public ReadOnly Property BottomRow As Integer
+        Public ReadOnly Property RightColumn As Integer
 
         Friend Sub New(t As Table)
             _t = t
         End Sub
+
+        ' The cells from the top-left to the bottom-right one, as a table's sub-selection takes them.
+        Public Shared Function Create(table As Table, topRow As Integer, leftColumn As Integer, bottomRow As Integer, rightColumn As Integer) As CellRange
+            table.CheckCell(topRow, leftColumn)
+            table.CheckCell(bottomRow, rightColumn)
+            Return New CellRange(table) With {._TopRow = topRow, ._LeftColumn = leftColumn, ._BottomRow = bottomRow, ._RightColumn = rightColumn}
+        End Function
 
         Default Public ReadOnly Property Item(row As Integer, column As Integer) As Cell
             Get
@@ -2014,6 +2327,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             MyBase.New(Point3d.Origin, ObjectId.Null)
         End Sub
 
+        ' The cells picked inside the table (none until set).
+        Public ReadOnly Property SubSelection As CellRange
+
+        Public ReadOnly Property HasSubSelection As Boolean
+            Get
+                Return SubSelection IsNot Nothing
+            End Get
+        End Property
+
+        Public Sub SetSubSelection(range As CellRange)
+            _SubSelection = range
+        End Sub
+
         Friend Sub CheckCell(row As Integer, column As Integer)
             If row < 0 OrElse row >= _rowHeights.Count OrElse column < 0 OrElse column >= _colWidths.Count Then
                 Throw New Autodesk.AutoCAD.Runtime.Exception(CType(StatusCode.InvalidIndex, ErrorStatus), "eInvalidIndex")
@@ -2104,6 +2430,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim tx As Transaction = db.TransactionManager.TopTransaction
             Dim bt As BlockTable = TryCast(db.BlockTableId.Target, BlockTable)
             Dim btr As BlockTableRecord = TryCast(BlockTableRecord.Target, BlockTableRecord)
+            ' The cells' MText objects are kept (in cell order) and given their new text, as the host keeps them.
+            Dim kept As New Queue(Of MText)
             If btr Is Nothing OrElse btr.IsErased Then
                 btr = New BlockTableRecord()
                 btr.Name = "*T"
@@ -2116,7 +2444,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 btr.UpgradeOpen()
                 For Each id As ObjectId In btr
                     Dim e As DBObject = id.Target
-                    If e IsNot Nothing AndAlso Not e.IsErased Then
+                    If TypeOf e Is MText AndAlso Not e.IsErased Then
+                        kept.Enqueue(DirectCast(e, MText))
+                    ElseIf e IsNot Nothing AndAlso Not e.IsErased Then
                         e.UpgradeOpen()
                         e.Erase()
                     End If
@@ -2136,7 +2466,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     Next
                     Dim text As String = cell.TextString
                     If text = "" Then Continue For
-                    Dim m As New MText()
+                    Dim m As MText = If(kept.Count > 0, kept.Dequeue(), New MText())
+                    m.UpgradeOpen()
                     m.SetPropertiesFrom(Me)
                     m._contents = text
                     m._attachment = cell.Alignment.Value
@@ -2145,9 +2476,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     m._styleId = cell.TextStyleId.Value
                     m._direction = _direction.GetNormal()
                     m._width = _colWidths(c) - 2 * _margin
+                    If Not m.ObjectId.IsNull Then Continue For
                     btr.AppendEntity(m)
                     If tx IsNot Nothing Then tx.AddNewlyCreatedDBObject(m, True)
                 Next
+            Next
+            For Each m In kept
+                m.UpgradeOpen()
+                m.Erase()
             Next
         End Sub
 
@@ -2177,6 +2513,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _colWidths(i) *= f
             Next
             _textHeight *= f
+            For Each c As TableCellData In _cells
+                c.Height *= f
+            Next
             _margin *= f
         End Sub
     End Class
@@ -2193,6 +2532,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
             MyBase.New(Point3d.Origin, ObjectId.Null)
         End Sub
+
+        Public Sub New(position As Point3d, blockTableRecord As ObjectId, columns As Integer, rows As Integer, columnSpacing As Double, rowSpacing As Double)
+            MyBase.New(position, blockTableRecord)
+            _columns = columns : _rows = rows : _columnSpacing = columnSpacing : _rowSpacing = rowSpacing
+        End Sub
+
+        Public ReadOnly Property Rows As Integer
+            Get
+                Return _rows
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As Integer
+            Get
+                Return _columns
+            End Get
+        End Property
 
         Public Property RowSpacing As Double
             Get

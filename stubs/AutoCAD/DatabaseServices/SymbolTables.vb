@@ -35,6 +35,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Function Add(value As SymbolTableRecord) As ObjectId
             If _db Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eNoDatabase")
             If String.IsNullOrEmpty(value._name) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eInvalidSymbolTableName")
+            ' A block named "*U" is anonymous: it takes the next free number, as the host names it.
+            If value._name.Equals("*U", StringComparison.OrdinalIgnoreCase) Then
+                Dim n = 1
+                While Lookup("*U" & n) IsNot Nothing : n += 1 : End While
+                value._name = "*U" & n
+            End If
             If Lookup(value._name) IsNot Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.DuplicateKey, ErrorStatus), "eDuplicateRecordName")
             Geo.Touch(Me)
             Dim id = _db.AddObject(value, ObjectId)
@@ -182,6 +188,43 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _isLocked = value
             End Set
         End Property
+
+        Public Property IsFrozen As Boolean
+            Get
+                Return _isFrozen
+            End Get
+            Set(value As Boolean)
+                _isFrozen = value
+            End Set
+        End Property
+
+        Public Property IsOff As Boolean
+            Get
+                Return _isOff
+            End Get
+            Set(value As Boolean)
+                _isOff = value
+            End Set
+        End Property
+
+        Public Property IsPlottable As Boolean
+            Get
+                Return _isPlottable
+            End Get
+            Set(value As Boolean)
+                _isPlottable = value
+            End Set
+        End Property
+
+        ' The layer's linetype, kept by name as entities keep theirs.
+        Public Property LinetypeObjectId As ObjectId
+            Get
+                Return If(_db Is Nothing, ObjectId.Null, _db.TableOf(Of LinetypeTableRecord)().LookupId(_linetype))
+            End Get
+            Set(value As ObjectId)
+                _linetype = CType(value.Target, LinetypeTableRecord).Name
+            End Set
+        End Property
     End Class
 
     Public Class TextStyleTableRecord
@@ -245,7 +288,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class LinetypeTableRecord
         Inherits SymbolTableRecord
-        Friend Sub New()
+        Public Sub New()
         End Sub
     End Class
 
@@ -316,6 +359,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function HasLayerState(name As String) As Boolean
             Return _db._layerStates.ContainsKey(name)
+        End Function
+
+        ' The names of the saved states (none are hidden or from xrefs here).
+        Public Function GetLayerStateNames(includeHidden As Boolean, includeXref As Boolean) As String()
+            Return _db._layerStates.Keys.ToArray()
         End Function
 
         Public Sub DeleteLayerState(name As String)

@@ -1,0 +1,61 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class AppIdDelete
+    Inherits System.Windows.Forms.Form
+
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.AppLst = New System.Windows.Forms.CheckedListBox()
+        Me.BtnLyo = New System.Windows.Forms.FlowLayoutPanel()
+        Me.Cancel = New System.Windows.Forms.Button()
+        Me.Accept = New System.Windows.Forms.Button()
+        Me.BtnLyo.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'AppLst
+        '
+        Me.AppLst.CheckOnClick = True
+        Me.AppLst.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.AppLst.Name = "AppLst"
+        '
+        'BtnLyo
+        '
+        Me.BtnLyo.AutoSize = True
+        Me.BtnLyo.Controls.Add(Me.Cancel)
+        Me.BtnLyo.Controls.Add(Me.Accept)
+        Me.BtnLyo.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.BtnLyo.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.BtnLyo.Name = "BtnLyo"
+        '
+        'Cancel
+        '
+        Me.Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Cancel.Name = "Cancel"
+        Me.Cancel.Text = "Cancel"
+        '
+        'Accept
+        '
+        Me.Accept.Name = "Accept"
+        Me.Accept.Text = "OK"
+        '
+        'AppIdDelete
+        '
+        Me.AcceptButton = Me.Accept
+        Me.CancelButton = Me.Cancel
+        Me.ClientSize = New System.Drawing.Size(300, 320)
+        Me.Controls.Add(Me.AppLst)
+        Me.Controls.Add(Me.BtnLyo)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow
+        Me.Name = "AppIdDelete"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Delete Application Ids"
+        Me.BtnLyo.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+
+    Friend WithEvents AppLst As System.Windows.Forms.CheckedListBox
+    Friend WithEvents BtnLyo As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents Cancel As System.Windows.Forms.Button
+    Friend WithEvents Accept As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,63 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class BlkPoints
+    Inherits System.Windows.Forms.Form
+
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.PntLst = New System.Windows.Forms.ListBox()
+        Me.BtnLyo = New System.Windows.Forms.FlowLayoutPanel()
+        Me.Cancel = New System.Windows.Forms.Button()
+        Me.Accept = New System.Windows.Forms.Button()
+        Me.BtnLyo.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'PntLst
+        '
+        Me.PntLst.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.PntLst.Name = "PntLst"
+        '
+        'BtnLyo
+        '
+        Me.BtnLyo.AutoSize = True
+        Me.BtnLyo.Controls.Add(Me.Cancel)
+        Me.BtnLyo.Controls.Add(Me.Accept)
+        Me.BtnLyo.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.BtnLyo.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.BtnLyo.Name = "BtnLyo"
+        '
+        'Cancel
+        '
+        Me.Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Cancel.Name = "Cancel"
+        Me.Cancel.Text = "Cancel"
+        '
+        'Accept
+        '
+        Me.Accept.Name = "Accept"
+        Me.Accept.Text = "OK"
+        '
+        'BlkPoints
+        '
+        Me.AcceptButton = Me.Accept
+        Me.CancelButton = Me.Cancel
+        Me.ClientSize = New System.Drawing.Size(240, 280)
+        Me.Controls.Add(Me.PntLst)
+        Me.Controls.Add(Me.BtnLyo)
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "BlkPoints"
+        Me.ShowIcon = False
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "ToolPac Point Symbols"
+        Me.BtnLyo.ResumeLayout(False)
+        Me.BtnLyo.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+
+    Friend WithEvents PntLst As System.Windows.Forms.ListBox
+    Friend WithEvents BtnLyo As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents Cancel As System.Windows.Forms.Button
+    Friend WithEvents Accept As System.Windows.Forms.Button
+End Class
