@@ -2,6 +2,8 @@
 ' The updater's tests and the plug-in's tests share this file; each holds its own Main.
 Partial Public Module Harness
     Public Seen As New List(Of String)
+    ' every dialog answered; Mono keeps a closed form's window until it is disposed
+    Public ReadOnly Shown As New HashSet(Of Form)
     Public Answer As Func(Of Form, Boolean)
 
     Private WithEvents Tick As Timer
@@ -46,6 +48,7 @@ Partial Public Module Harness
                 Dim txt As String = f.Text & ": " & String.Join(" ", Texts(f))
                 Console.WriteLine("[dialog] " & txt)
                 Seen.Add(txt)
+                Shown.Add(f)
                 If Answer Is Nothing OrElse Not Answer(f) Then Press(f, "Cancel", "OK")
             End If
         Next

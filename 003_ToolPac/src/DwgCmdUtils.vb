@@ -9,7 +9,7 @@ Imports Autodesk.AutoCAD.Geometry
 ''' collection, then opened again or attached as external references) and the drawing properties
 ''' (the summary fields and custom properties) set, copied, exported and imported.
 ''' </summary>
-Public Module DwgCmdUtils
+Partial Public Module DwgCmdUtils
 
 #Region "Collections"
 

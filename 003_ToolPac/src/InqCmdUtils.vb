@@ -7,7 +7,7 @@ Imports Autodesk.AutoCAD.Runtime
 ''' Inquiry commands that measure with picked points: areas, distances, coordinates and alternate units,
 ''' written to the command line in decimal units (the "precision" ones with 8 places).
 ''' </summary>
-Public Module InqCmdUtils
+Partial Public Module InqCmdUtils
 
     ' A distance in decimal units with the drawing's places (LUPREC) or the given ones.
     Friend Function Fmt(ByVal Dbl As Double, Optional ByVal DecPla As Integer = -1) As String

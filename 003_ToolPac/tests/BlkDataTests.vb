@@ -4,11 +4,16 @@ Imports Autodesk.AutoCAD.Geometry
 ' Block commands behind the licence: counts, minserts, dynamic blocks, numbered inserts, block review and definitions,
 ' and attribute values moved to and from data files through dsdbsjet.
 Public Class BlkDataTests
+    Implements IDisposable
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "BlkDataTests", Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Fresh()
         Directory.CreateDirectory(Dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dir, True)
     End Sub
 
     ' A block: a unit circle and an attribute definition for each tag.

@@ -4,11 +4,16 @@ Imports Autodesk.AutoCAD.Geometry
 
 ' The block commands that scale, copy, replace, update, list, redefine, select and sum up inserts, on blocks made here.
 Public Class BlkRedTests
+    Implements IDisposable
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "BlkRedTests", Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Fresh()
         Directory.CreateDirectory(Dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dir, True)
     End Sub
 
     ' A block definition of the drawing holding the entities.

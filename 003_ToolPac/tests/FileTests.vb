@@ -5,11 +5,16 @@ Imports Autodesk.AutoCAD.Geometry
 ' The drawing file commands (backups, opening, recovering, purging, saving, closing and converting drawings)
 ' on drawing files each test writes in a folder of its own.
 Public Class FileTests
+    Implements IDisposable
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "FileTests", Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Fresh()
         Directory.CreateDirectory(Dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dir, True)
     End Sub
 
     ' A drawing file in the test's folder holding the entities.

@@ -298,6 +298,7 @@ Public Class GeneralTests
         Run("GenPltFil")
         Assert.Contains(Seen, Function(t) t.Contains("Select One Plot File"))
         Assert.Equal({"b.pdf", "c.txt", "p.plt"}, Directory.GetFiles(dir).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        Directory.Delete(dir, True)
     End Sub
 
     <Fact>
@@ -322,6 +323,7 @@ Public Class GeneralTests
                 Return String.Join("|", {a, t}.Select(Function(o) CType(tr.GetObject(d.GetObjectId(False, o.Handle, 0), OpenMode.ForRead), DBText).TextString))
             End Using
         End Function))
+        Directory.Delete(dir, True)
     End Sub
 
     <Fact>

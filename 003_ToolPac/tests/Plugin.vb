@@ -23,6 +23,11 @@ Public Module Plugin
         Dim unused = Loaded.Value
         Answer = Nothing
         OnUi(Sub()
+                 ' the last test's dialogs and palettes disposed, so Mono has no windows left to finalize when the tests are unloaded
+                 For Each f In Shown.Concat(System.Windows.Forms.Application.OpenForms.Cast(Of Form)).ToList
+                     f.Dispose()
+                 Next
+                 Shown.Clear()
                  For Each d In Application.DocumentManager.Cast(Of Document).ToList
                      d.CloseAndDiscard()
                  Next

@@ -4,10 +4,15 @@ Imports Autodesk.AutoCAD.DatabaseServices
 ' The drawing collections (DwgColSav ... DwgColXrf) and drawing properties (DwgPrpCmd ... DwgPrpPst) run behind the
 ' licence on drawings saved here.
 Public Class PropsTests
+    Implements IDisposable
     Private ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "i8g-" & Guid.NewGuid.ToString("N"))).FullName
 
     Public Sub New()
         Fresh()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dir, True)
     End Sub
 
     ' A drawing file with its title and a custom property ("name=value").

@@ -4,8 +4,13 @@ Imports Autodesk.AutoCAD.Geometry
 ' Table commands behind the licence: tables made from text, blocks and dates, sent to and read from the clipboard
 ' and files, and edited (codes stripped, joined, sorted, scaled).
 Public Class TableTests
+    Implements IDisposable
     Public Sub New()
         Fresh()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Directory.Exists(Path.Combine(Path.GetTempPath(), "TableTests")) Then Directory.Delete(Path.Combine(Path.GetTempPath(), "TableTests"), True)
     End Sub
 
     ' A file name in a new folder of the test run.
