@@ -223,27 +223,10 @@ Public Module ImpCmdUtils
             For Each PdfPag As UglyToad.PdfPig.Content.Page In PdfDoc.GetPages() : PagWid.Add(PdfPag.Width / 72) : Next
         End Using
         Using ActTra As Transaction = ActDbs().TransactionManager.StartTransaction
-            Dim DicKey As String = UnderlayDefinition.GetDictionaryKey(GetType(PdfDefinition))
-            Dim NodDic As DBDictionary = ActTra.GetObject(ActDbs().NamedObjectsDictionaryId, OpenMode.ForWrite)
-            If Not NodDic.Contains(DicKey) Then
-                Dim NewDic As New DBDictionary
-                NodDic.SetAt(DicKey, NewDic)
-                ActTra.AddNewlyCreatedDBObject(NewDic, True)
-            End If
-            Dim PdfDic As DBDictionary = ActTra.GetObject(NodDic.GetAt(DicKey), OpenMode.ForWrite)
             Dim MdlSpc As BlockTableRecord = ModelSpace(ActDbs(), OpenMode.ForWrite)
             Dim PagOff As Double = 0
             For PagIdx As Integer = 1 To PagWid.Count
-                Dim DefKey As String = Path.GetFileNameWithoutExtension(PdfNam) & " - " & PagIdx
-                Dim DefOid As ObjectId
-                If PdfDic.Contains(DefKey) Then
-                    DefOid = PdfDic.GetAt(DefKey)
-                Else
-                    Dim NewDef As New PdfDefinition With {.SourceFileName = PdfNam, .ItemName = PagIdx.ToString}
-                    DefOid = PdfDic.SetAt(DefKey, NewDef)
-                    ActTra.AddNewlyCreatedDBObject(NewDef, True)
-                    NewDef.Load("")
-                End If
+                Dim DefOid As ObjectId = PdfPageDef(ActTra, Path.GetFileNameWithoutExtension(PdfNam) & " - " & PagIdx, PdfNam, PagIdx)
                 Dim NewRef As New PdfReference With {.DefinitionId = DefOid}
                 NewRef.SetDatabaseDefaults()
                 NewRef.Position = PntRes.Value + New Vector3d(PagOff, 0, 0)
@@ -255,5 +238,26 @@ Public Module ImpCmdUtils
         End Using
         EchoString(ActEdt(), "DS> Total of (" & PagWid.Count & ") PDF pages attached.", True)
     End Sub
+
+    ''' <summary>
+    ''' The definition, under the key in the drawing's PDF dictionary, of a page (1 on) of a PDF file; the dictionary and
+    ''' the definition are made (and the page loaded) where missing.
+    ''' </summary>
+    Friend Function PdfPageDef(ByVal ActTra As Transaction, ByVal DefKey As String, ByVal PdfNam As String, ByVal PagNum As Integer) As ObjectId
+        Dim DicKey As String = UnderlayDefinition.GetDictionaryKey(GetType(PdfDefinition))
+        Dim NodDic As DBDictionary = ActTra.GetObject(ActDbs().NamedObjectsDictionaryId, OpenMode.ForWrite)
+        If Not NodDic.Contains(DicKey) Then
+            Dim NewDic As New DBDictionary
+            NodDic.SetAt(DicKey, NewDic)
+            ActTra.AddNewlyCreatedDBObject(NewDic, True)
+        End If
+        Dim PdfDic As DBDictionary = ActTra.GetObject(NodDic.GetAt(DicKey), OpenMode.ForWrite)
+        If PdfDic.Contains(DefKey) Then Return PdfDic.GetAt(DefKey)
+        Dim NewDef As New PdfDefinition With {.SourceFileName = PdfNam, .ItemName = PagNum.ToString}
+        Dim DefOid As ObjectId = PdfDic.SetAt(DefKey, NewDef)
+        ActTra.AddNewlyCreatedDBObject(NewDef, True)
+        NewDef.Load("")
+        Return DefOid
+    End Function
 
 End Module

@@ -30,27 +30,11 @@ Public Class LyoUnderlay
         End If
         Dim LyoCnt As Integer = 0
         Using ActTra As Transaction = ActDbs().TransactionManager.StartTransaction
-            Dim DicKey As String = UnderlayDefinition.GetDictionaryKey(GetType(PdfDefinition))
-            Dim NodDic As DBDictionary = ActTra.GetObject(ActDbs().NamedObjectsDictionaryId, OpenMode.ForWrite)
-            If Not NodDic.Contains(DicKey) Then
-                Dim NewDic As New DBDictionary
-                NodDic.SetAt(DicKey, NewDic)
-                ActTra.AddNewlyCreatedDBObject(NewDic, True)
-            End If
-            Dim PdfDic As DBDictionary = ActTra.GetObject(NodDic.GetAt(DicKey), OpenMode.ForWrite)
             Dim LyoNms As List(Of String) = LyoCmdUtils.LayoutNames(True)
             For Each PagIdx As Integer In PagLst.CheckedIndices
                 Dim LyoNam As String = CStr(PagLst.Items(PagIdx))
                 If LyoNms.Contains(LyoNam, StringComparer.OrdinalIgnoreCase) Then Continue For
-                Dim DefOid As ObjectId
-                If PdfDic.Contains(LyoNam) Then
-                    DefOid = PdfDic.GetAt(LyoNam)
-                Else
-                    Dim NewDef As New PdfDefinition With {.SourceFileName = PdfFil.Text, .ItemName = CStr(PagIdx + 1)}
-                    DefOid = PdfDic.SetAt(LyoNam, NewDef)
-                    ActTra.AddNewlyCreatedDBObject(NewDef, True)
-                    NewDef.Load("")
-                End If
+                Dim DefOid As ObjectId = ImpCmdUtils.PdfPageDef(ActTra, LyoNam, PdfFil.Text, PagIdx + 1)
                 Dim LyoObj As Layout = ActTra.GetObject(LayoutManager.Current.CreateLayout(LyoNam), OpenMode.ForRead)
                 Dim PapSpc As BlockTableRecord = ActTra.GetObject(LyoObj.BlockTableRecordId, OpenMode.ForWrite)
                 Dim NewRef As New PdfReference With {.DefinitionId = DefOid}
