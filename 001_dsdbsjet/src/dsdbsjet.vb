@@ -109,7 +109,7 @@ Module dsdbsjet
 
                                     Dim Rec As String = ""
                                     For col As Integer = 0 To Tab.Columns.Count - 1
-                                        Rec &= IIf(Rec.Length > 0, "¦", "")
+                                        Rec &= IIf(col > 0, "¦", "")
                                         Rec &= Tab.Rows(row).Item(col).ToString
                                     Next
 

@@ -62,6 +62,10 @@ Public Class DsdbsjetTests
     Public Sub GetAllData_WritesHeaderAndRowsJoinedWithBrokenBar()
         Run("/GetAllData", P("people.csv"), "people.csv", P("out.txt"))
         Assert.Equal({"Name¦Age¦Score", "Ann¦31¦1.5", "Bob¦42¦2.25"}, Lines(File.ReadAllText(P("out.txt"))))
+        ' empty first fields keep their separators
+        File.WriteAllText(P("gaps.csv"), "A,B,C,D,E" & vbLf & ",7,7,,L3" & vbLf)
+        Run("/GetAllData", P("gaps.csv"), "gaps.csv", P("gaps.txt"))
+        Assert.Equal("¦7¦7¦¦L3", Lines(File.ReadAllText(P("gaps.txt")))(1))
     End Sub
 
     <Fact>

@@ -1366,18 +1366,20 @@ Public Module AnnCmdUtils
                             Next
                         End If
 
-                    Case = "AcDbDimension"
+                    Case "AcDbAlignedDimension", "AcDbRotatedDimension", "AcDbArcDimension", "AcDbDiametricDimension", "AcDbRadialDimension",
+                         "AcDbRadialDimensionLarge", "AcDb2LineAngularDimension", "AcDb3PointAngularDimension", "AcDbOrdinateDimension"
 
                         Dim DimMText As MText = SupExtDimension.Mtext(AnnoId.GetObject(OpenMode.ForWrite))
                         ' The turn is always about the world Z axis through the object's own
                         ' anchor, so positions do not move.
                         DimMText.TransformBy(Matrix3d.Rotation(PickRes.Value, New Vector3d(0, 0, 1), DimMText.Location))
 
-                    Case = "AcDbMleader"
+                    Case = "AcDbMLeader"
 
                         Dim OneLead = CType(AnnoId.GetObject(OpenMode.ForWrite), MLeader)
                         Dim MT As MText = OneLead.MText
                         MT.TransformBy(Matrix3d.Rotation(PickRes.Value, New Vector3d(0, 0, 1), MT.Location))
+                        OneLead.MText = MT
 
                     Case = "AcDbMText"
 

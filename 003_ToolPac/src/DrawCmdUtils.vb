@@ -817,7 +817,7 @@ Public Module DrawCmdUtils
 
         ' select order lead
         Dim tvs As New List(Of TypedValue)()
-        tvs.Add(New TypedValue(CInt(DxfCode.Operator), "DIMENSION,LEADER,MULTILEADER"))
+        tvs.Add(New TypedValue(CInt(DxfCode.Start), "DIMENSION,LEADER,MULTILEADER"))
         Dim selFtr As New SelectionFilter(tvs.ToArray())
         Dim selPmt As PromptSelectionResult = SupExtEditor.ActEdt().GetSelection(selFtr)
         If selPmt.Status <> PromptStatus.OK Then Exit Sub
@@ -825,7 +825,7 @@ Public Module DrawCmdUtils
         Using oTrs As Transaction = SupExtDatabase.ActDbs().TransactionManager.StartTransaction()
 
             For Each oId As ObjectId In selPmt.Value.GetObjectIds
-                ' Ordinate dimensions use their origin, leaders their start point and multileaders
+                ' Ordinate dimensions use their defining point, leaders their start point and multileaders
                 ' their first vertex. Other dimensions leave the point at (0,0,0).
                 Dim ptrCrd As Point3d = New Point3d
                 ' The entity is opened for write because its text is replaced.
@@ -833,7 +833,7 @@ Public Module DrawCmdUtils
                 If TypeOf curEnt Is Dimension Then
                     Dim curDim As Dimension = DirectCast(curEnt, Dimension)
                     If TypeOf curDim Is OrdinateDimension Then
-                        ptrCrd = DirectCast(curDim, OrdinateDimension).Origin
+                        ptrCrd = DirectCast(curDim, OrdinateDimension).DefiningPoint
                     End If
                 ElseIf TypeOf curEnt Is Leader Then
                     ptrCrd = DirectCast(curEnt, Leader).StartPoint
@@ -995,7 +995,7 @@ Public Module DrawCmdUtils
                     Select Case pkrKeySeg.StringResult
                         Case "Begin"
                             Dim ftrTvs As New List(Of TypedValue)()
-                            ftrTvs.Add(New TypedValue(CInt(DxfCode.Operator), "MLINE,POLYLINE,LWPOLYLINE,SPLINE"))
+                            ftrTvs.Add(New TypedValue(CInt(DxfCode.Start), "MLINE,POLYLINE,LWPOLYLINE,SPLINE"))
                             Dim ftrObj As New SelectionFilter(ftrTvs.ToArray())
                             SupExtEditor.ActEdt().WriteMessage(vbLf + "DS> Select Geometry to Add Jumps ...")
                             Dim selRes As PromptSelectionResult = SupExtEditor.ActEdt().GetSelection(ftrObj)

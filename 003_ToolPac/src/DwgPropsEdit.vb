@@ -330,7 +330,7 @@ Public Class DwgPropsEdit
         End If
     End Sub
 
-    Private Sub TbrBot_Click(sender As Object, e As EventArgs)
+    Private Sub TbrBot_Click(sender As Object, e As EventArgs) Handles TbrBot.Click
         GenDataGrid.MoveRowsToBottom(CusGrd)
     End Sub
     ''' <summary>
@@ -339,7 +339,7 @@ Public Class DwgPropsEdit
     Private Sub TbrCol_Click(sender As Object, e As EventArgs) Handles TbrCol.Click
         If TbrCol.Text = "F" Then TbrCol.Text = "V" Else If TbrCol.Text = "V" Then TbrCol.Text = "F"
     End Sub
-    Private Sub TbrDnn_Click(sender As Object, e As EventArgs)
+    Private Sub TbrDnn_Click(sender As Object, e As EventArgs) Handles TbrDnn.Click
         GenDataGrid.MoveRowsDown(CusGrd)
     End Sub
     ''' <summary>

@@ -1160,7 +1160,7 @@ Public Module ImgCmdUtils
                         ' The exception message ends with the keyword that was typed. COLOR opens
                         ' the colour prompt, DELETE toggles erasing, and anything else just
                         ' prompts again.
-                        If ErrMsg.EndsWith("COLOR") Then
+                        If ErrMsg.EndsWith("COLOR", StringComparison.OrdinalIgnoreCase) Then
                             Dim PkwOpt As New PromptKeywordOptions(vbCrLf & "DS> Draw Color:")
                             PkwOpt.Keywords.Add("Black")
                             PkwOpt.Keywords.Add("Object")
@@ -1171,7 +1171,7 @@ Public Module ImgCmdUtils
                             If PkwRes.Status = PromptStatus.OK Or PkwRes.Status = PromptStatus.None Then
                                 DrwCol = PkwRes.StringResult
                             End If
-                        ElseIf ErrMsg.EndsWith("DELETE") Then
+                        ElseIf ErrMsg.EndsWith("DELETE", StringComparison.OrdinalIgnoreCase) Then
                             DelObj = Not DelObj
                         End If
                     End If

@@ -168,10 +168,12 @@ Public Class AnnotationTests
 
     <Fact>
     Public Sub AnnRotIns_AboutOwnPosition()
-        Dim h = Add(D("a", 3, 4), M("b", 7, 1))
-        Run("AnnRotIns", h(0) & " " & h(1), "90")
+        Dim h = Add(D("a", 3, 4), M("b", 7, 1), New AlignedDimension(P(0, 0), P(10, 0), P(5, 3), "", ObjectId.Null), New MLeader With {.MText = M("c", 9, 9)})
+        Run("AnnRotIns", String.Join(" ", h), "90")
         Assert.Equal(Math.PI / 2, All(Of DBText)()(0).Rotation, 6)
         Assert.Equal(Math.PI / 2, All(Of MText)()(0).Rotation, 6)
+        Assert.Equal(Math.PI / 2, All(Of MLeader)()(0).MText.Rotation, 6)
+        Assert.Equal(Math.PI / 2, ToolPac.SupExtDimension.Mtext(All(Of AlignedDimension)()(0)).Rotation, 6)
     End Sub
 
     <Fact>

@@ -121,14 +121,14 @@ Public Class BlkInsTests
         Assert.Equal("North", ToolPac.AppSupport.DiaRes)
         Assert.Equal("North", Reg("BlkInsPts", "PntNam"))
         ' The host's window is brought forward before the insert is sent: the stand-in has none, so the command ends there.
-        Assert.Matches("System.ArgumentException: Process 'CAD host stand-in - \[Drawing\d+.dwg\]' was not found.", out)
+        Assert.Matches("System.ArgumentException: Process 'AutoCAD \(stand-in\) - \[Drawing\d+.dwg\]' was not found.", out)
     End Sub
 
     <Fact>
     Public Sub BlkInsPlc_AnInsertPerRow_ColumnsMappedByTheirHeaders()
         Blk("A", "ROOM") : Blk("B")
         Dim csv = Path.Combine(Dir, "pts.csv")
-        File.WriteAllText(csv, "BlockName,XCoord,YCoord,Room,Layer" & vbLf & "A,1,2,Hall,L1" & vbLf & "B,5,6,,L2" & vbLf)
+        File.WriteAllText(csv, "BlockName,XCoord,YCoord,Room,Layer" & vbLf & "A,1,2,Hall,L1" & vbLf & ",7,7,,L3" & vbLf & "B,5,6,,L2" & vbLf)
         Dlg(Of ToolPac.BlkPlace)("BlkInsPlc", Sub(f)
                                                  C(f, "FilNam").Text = csv
                                                  CType(C(f, "TblRet"), Button).PerformClick()

@@ -179,13 +179,13 @@ Public Class DwgTests
 
     <Fact>
     Public Sub DwgEduScn_OnlyOlderAutoCadScans_TheScanFindsTheMarker()
-        Assert.Contains("Not Applicable [CAD host stand-in]", Run("DwgEduScn"))
+        Assert.Contains("Educational Flag Detection Removed in AutoCAD 2015+", Run("DwgEduScn"))
         Dim vars = CType(GetType(Application).Assembly.GetType("Autodesk.AutoCAD.ApplicationServices.SystemVariables").GetField("AppVars", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), IDictionary(Of String, Object))
         Dim was = (vars("PRODUCT"), vars("ACADVER"))
         Try
-            vars("PRODUCT") = "AutoCAD"
-            vars("ACADVER") = "20.1s"
-            Assert.Contains("Educational Flag Detection Removed in AutoCAD 2015+", Run("DwgEduScn"))
+            vars("PRODUCT") = "IntelliCAD"
+            Assert.Contains("Not Applicable [IntelliCAD]", Run("DwgEduScn"))
+            vars("PRODUCT") = was.Item1
             vars("ACADVER") = "19.1s"
             Dim edu = Dwg("edu", "", (New DBText With {.TextString = "Produced by an Educational Product"}, "0"))
             Dim st As String() = Nothing

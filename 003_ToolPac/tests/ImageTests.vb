@@ -183,6 +183,12 @@ Public Class ImageTests
         Dim f = FileOf(Img.Single)
         Assert.Equal({Color.Red.ToArgb, Color.White.ToArgb}, {Px(f, 50, 50), Px(f, 50, 20)})
         Assert.Empty(All(Of Line))
+        ' keywords as shown: COlor then Black, DElete keeps the object
+        Fresh()
+        Att(Pic("drw2.png", 100, 100, Color.White), 0, 0, 10)
+        Assert.Contains("Color:Black,  Delete:False", Run("ImgDrwObj", "COlor", "Black", "DElete", Add(New Line(Pt(1, 8), Pt(9, 8)) With {.ColorIndex = 1})(0)))
+        Assert.Equal(Color.Black.ToArgb, Px(FileOf(Img.Single), 50, 20))
+        Assert.Single(All(Of Line))
     End Sub
 
     <Fact>
@@ -235,7 +241,7 @@ Public Class ImageTests
         Dim fil = Pic("bnd.png", 3, 2, Color.Lime), main As Form = Nothing
         ' The host's main window, which the command brings forward before it queues the insert.
         OnUi(Sub()
-                 main = New Form With {.Text = "CAD host stand-in - [" & Path.GetFileName(Application.DocumentManager.MdiActiveDocument.Name) & "]"}
+                 main = New Form With {.Text = "AutoCAD (stand-in) - [" & Path.GetFileName(Application.DocumentManager.MdiActiveDocument.Name) & "]"}
                  main.Show()
              End Sub)
         Dim out = Dlg(Of ImgBindSng)("ImgBndBlk", Sub(f)

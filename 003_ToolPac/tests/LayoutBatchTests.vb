@@ -90,11 +90,12 @@ Public Class LayoutBatchTests
         End Using
     End Sub
 
-    ' The host's PRODUCT, set for the test only (the face command needs a host with STL output).
-    Private Shared Sub Product(name As String)
+    ' The host's PRODUCT, set for the test only (the face command needs a host with STL output, which only AutoCAD has).
+    Private Shared Function Product(name As String) As String
         Dim vars = CType(GetType(SystemVariables).GetField("AppVars", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Dictionary(Of String, Object))
+        Product = CStr(vars("PRODUCT"))
         vars("PRODUCT") = name
-    End Sub
+    End Function
 
     ' A 10 x 5 x 2 box on layer 0 coloured red.
     Private Shared Function Box() As String
@@ -109,20 +110,21 @@ Public Class LayoutBatchTests
 
     <Fact>
     Public Sub SolExpFac_SolidBecomesFacesOfItsSurface_OnlyOnAHostWithStlOutput()
-        Dim h = Box()
-        Assert.Contains("Current engine cannot process this command", Run("SolExpFac", h))
-        Assert.Single(All(Of Solid3d))
-        Product("AutoCAD stand-in")
+        Dim h = {Box(), Box()}
+        Dim was = Product("IntelliCAD")
         Try
-            Assert.Contains("1 Solid(s) Exploded to 12 Face(s)", Run("SolExpFac", h))
+            Assert.Contains("Current engine cannot process this command", Run("SolExpFac", h(0)))
         Finally
-            Product("CAD host stand-in")
+            Product(was)
         End Try
+        Assert.Equal(2, All(Of Solid3d).Count)
+        ' the host stand-in is AutoCAD
+        Assert.Contains("2 Solid(s) Exploded to 24 Face(s)", Run("SolExpFac", String.Join(" ", h)))
         Assert.Empty(All(Of Solid3d))
         Dim fcs = All(Of Face)()
         Assert.True(fcs.All(Function(f) f.ColorIndex = 1 AndAlso f.GetVertexAt(2) = f.GetVertexAt(3)))
         Dim area = fcs.Sum(Function(f) f.GetVertexAt(0).GetVectorTo(f.GetVertexAt(1)).CrossProduct(f.GetVertexAt(0).GetVectorTo(f.GetVertexAt(2))).Length / 2)
-        Assert.Equal(2 * (50 + 20 + 10), area, 9)
+        Assert.Equal(2 * 2 * (50 + 20 + 10), area, 9)
     End Sub
 
     <Fact>
@@ -133,12 +135,7 @@ Public Class LayoutBatchTests
         Assert.Contains(Seen, Function(s) s.Contains("No PDF Pages Selected"))
         Assert.Equal({"Layout1"}, ToolPac.LyoCmdUtils.LayoutNames().ToArray)
         Dim line = Add(New Line(Point3d.Origin, New Point3d(1, 1, 0)))
-        Product("AutoCAD stand-in")
-        Try
-            Assert.DoesNotContain("Exploded", Run("SolExpFac", line(0)))
-        Finally
-            Product("CAD host stand-in")
-        End Try
+        Assert.DoesNotContain("Exploded", Run("SolExpFac", line(0)))
         Assert.Single(All(Of Line))
     End Sub
 End Class

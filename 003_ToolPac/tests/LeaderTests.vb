@@ -65,6 +65,15 @@ Public Class LeaderTests
     End Sub
 
     <Fact>
+    Public Sub LeaCru_AnOrdinateLabelTakesItsDefiningPoint_ALineIsNotSelected()
+        Run("DrwLabCrd", "3.25,4", "6,8")
+        Add(New Line(New Point3d(0, 0, 0), New Point3d(5, 5, 0)))
+        Dim out = Run("DrwLeaCru", "ALL")
+        Assert.Equal("N:4.0000\PE:3.2500", All(Of OrdinateDimension)().Single.DimensionText)
+        Assert.Contains("1 found", out)
+    End Sub
+
+    <Fact>
     Public Sub LeaDis_LabelsTheLengthOfThePickedSegment()
         Dim h = Add(New Line(New Point3d(0, 0, 0), New Point3d(10, 0, 0)))
         Run("DrwLeaDis", h(0) & " 3,0", "5,5")

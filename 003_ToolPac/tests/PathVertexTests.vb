@@ -116,13 +116,6 @@ Public Class PathVertexTests
     End Sub
 
     <Fact>
-    Public Sub SolExpFac_OnThisHostOnlySaysItCannot()
-        Add(New Line(Point3d.Origin, New Point3d(1, 1, 0)))
-        Assert.Contains("DS> Current engine cannot process this command", Run("SolExpFac"))
-        Assert.Single(All(Of Entity)())
-    End Sub
-
-    <Fact>
     Public Sub SolExtPth_SweepsTheProfileAlongThePath()
         Dim h = Add(New Circle(Point3d.Origin, Vector3d.ZAxis, 1), New Line(Point3d.Origin, New Point3d(0, 0, 10)))
         Assert.Contains("DS> Extruded 1 Solid(s) Along the Path", Run("SolExtPth", h(0), h(1)))

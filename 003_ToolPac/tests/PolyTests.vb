@@ -164,7 +164,8 @@ Public Class PolyTests
     Public Sub PlnOfs3dp_CopyAwayAndUp()
         Dim h = Add(P3(P(0, 0), P(10, 0), P(20, 0)))
         Run("PlnOfs3dp", "3", "2", h(0) & " 5,0", "5,5")
-        ' the stand-in is no AutoCAD: the code takes the IntelliCAD key, the other side for the offset helper
+        Assert.Equal({P(0, 3, 2), P(10, 3, 2), P(20, 3, 2)}, Pts(All(Of Polyline3d)().Last))
+        Run("PlnOfs3dp", "3", "2", h(0) & " 5,0", "5,-5")
         Assert.Equal({P(0, -3, 2), P(10, -3, 2), P(20, -3, 2)}, Pts(All(Of Polyline3d)().Last))
         Assert.Equal("3", CStr(Reg("PlnOfs3dp", "HorDis")))
     End Sub

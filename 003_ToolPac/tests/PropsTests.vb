@@ -20,7 +20,9 @@ Public Class PropsTests
         Dim file = Path.Combine(If(folder, Dir), name & ".dwg")
         Using db As New Database(True, True)
             Dim sb As New DatabaseSummaryInfoBuilder(db.SummaryInfo) With {.Title = title}
-            If custom IsNot Nothing Then sb.CustomPropertyTable.Add(custom.Split("="c)(0), custom.Split("="c)(1))
+            For Each c In If(custom, "").Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+                sb.CustomPropertyTable.Add(c.Split("="c)(0), c.Split("="c)(1))
+            Next
             db.SummaryInfo = sb.ToDatabaseSummaryInfo
             db.SaveAs(file, DwgVersion.Current)
         End Using
@@ -188,7 +190,7 @@ Public Class PropsTests
 
     <Fact>
     Public Sub DwgPrpEdt_ListsTheFolderDrawings_SavesTheEditedSummary()
-        Dim a = Dwg("A", "Old", Nothing, "Client=Acme")
+        Dim a = Dwg("A", "Old", Nothing, "Client=Acme;Job=7;Site=X")
         File.WriteAllText(Path.Combine(Dir, "notes.txt"), "")
         Dim subDir = Directory.CreateDirectory(Path.Combine(Dir, "Sub")).FullName
         Dwg("B", "", subDir)
@@ -208,6 +210,12 @@ Public Class PropsTests
                      Assert.Equal("Old", tit.Text)
                      Assert.Equal({"Client", "Acme"}, {grd(0, 0).Value, grd(1, 0).Value})
                      tit.Text = "New"
+                     ' Client moves down one, then Job to the bottom.
+                     Dim bar = CType(Find(f, Function(c) c.Name = "CusBar"), ToolStrip)
+                     grd.ClearSelection() : grd.Rows(0).Selected = True
+                     bar.Items("TbrDnn").PerformClick()
+                     grd.ClearSelection() : grd.Rows(0).Selected = True
+                     bar.Items("TbrBot").PerformClick()
                      CType(Find(f, Function(c) c.Name = "RepTbr"), ToolStrip).Items("MasSav").PerformClick()
                      ' The tree moves to the folder below: its drawings are listed.
                      tree.Path = subDir
@@ -219,7 +227,7 @@ Public Class PropsTests
         Assert.Equal({"A.dwg", "B.dwg"}, files)
         Dim sb = Summary(a)
         Assert.Equal("New", sb.Title)
-        Assert.Equal("Acme", sb.CustomPropertyTable("Client"))
+        Assert.Equal({"Client", "Site", "Job"}, sb.CustomPropertyTable.Keys.Cast(Of String))
         Assert.True(File.Exists(Path.Combine(Dir, "A.bak")))
     End Sub
 

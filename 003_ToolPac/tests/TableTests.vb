@@ -123,10 +123,11 @@ Public Class TableTests
     <Fact>
     Public Sub TblExpXls_FirstRowNamesTheColumns_TblImpXls_ReadsTheSheet()
         Dim t = Tbl(0, "Name|Qty", "Bolt|4", "Nut|9")
-        Dim xls = Tmp("t.xlsx")
-        Pick(xls) : Run("TblExpXls", t)
-        Pick(xls) : Run("TblImpXls", "0,-10")
-        Assert.Equal("0,-10:Name|Qty;Bolt|4;Nut|9", Tables()(1))
+        For Each xls In {Tmp("t.xlsx"), Tmp("t.xls")}
+            Pick(xls) : Run("TblExpXls", t)
+            Pick(xls) : Run("TblImpXls", "0,-10")
+            Assert.Equal("0,-10:Name|Qty;Bolt|4;Nut|9", Tables().Last)
+        Next
     End Sub
 
     <Fact>
@@ -193,13 +194,16 @@ Public Class TableTests
 
     <Fact>
     Public Sub TblMakNew_EmptyRowsAndColumnsUnderTheTitle_SizesKept()
-        Fill(Of ToolPac.TblCreateNew)(Sub(f)
-                                         Ctl(Of NumericUpDown)(f, "RowNum").Value = 2
-                                         Ctl(Of NumericUpDown)(f, "ColNum").Value = 3
-                                         Ctl(Of TextBox)(f, "TblTit").Text = "Parts"
-                                     End Sub)
-        Run("TblMakNew", "1,2")
-        Assert.Equal({"1,2:Parts||;||;||"}, Tables())
+        ' twice: each table has its own anonymous block
+        For Each at In {"1,2", "1,20"}
+            Fill(Of ToolPac.TblCreateNew)(Sub(f)
+                                             Ctl(Of NumericUpDown)(f, "RowNum").Value = 2
+                                             Ctl(Of NumericUpDown)(f, "ColNum").Value = 3
+                                             Ctl(Of TextBox)(f, "TblTit").Text = "Parts"
+                                         End Sub)
+            Run("TblMakNew", at)
+        Next
+        Assert.Equal({"1,2:Parts||;||;||", "1,20:Parts||;||;||"}, Tables())
         Assert.Equal(3, CInt(Reg("TblMakNew", "ColNum")))
     End Sub
 

@@ -75,7 +75,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     ' The host's system variables: application-wide ones, per-drawing ones kept in each document, and ones read from the drawing itself.
     Friend NotInheritable Class SystemVariables
         Private Shared ReadOnly AppVars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
-            {"ACADVER", "24.1s"}, {"PRODUCT", "CAD host stand-in"}, {"PROGRAM", "host"}, {"PLATFORM", Environment.OSVersion.VersionString},
+            {"ACADVER", "24.1s"}, {"PRODUCT", "AutoCAD (stand-in)"}, {"PROGRAM", "host"}, {"PLATFORM", Environment.OSVersion.VersionString},
             {"LOGINNAME", Environment.UserName}, {"CMDECHO", 1S}, {"OSMODE", 4133S}, {"PICKFIRST", 1S}, {"FILEDIA", 1S}, {"CMDDIA", 1S},
             {"EXPERT", 0S}, {"HIGHLIGHT", 1S}, {"LAYOUTREGENCTL", 2S}, {"SORTENTS", 127S}, {"COLORTHEME", 1S}}
         Private Shared ReadOnly ReadOnlyNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {

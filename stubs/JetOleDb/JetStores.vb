@@ -336,7 +336,7 @@ Namespace Global.System.Data.OleDb
 
         Protected Overrides Sub Save(ByVal table As DataTable)
             Dim i As Integer = Book.GetSheetIndex(table.TableName)
-            If i >= 0 Then Book.RemoveSheetAt(i)
+            If Book.GetSheet(table.TableName) IsNot Nothing Then Book.RemoveSheetAt(i)
             Dim sheet As NPOI.SS.UserModel.ISheet = Book.CreateSheet(table.TableName)
             Dim header As NPOI.SS.UserModel.IRow = sheet.CreateRow(0)
             For c As Integer = 0 To table.Columns.Count - 1

@@ -35,11 +35,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Function Add(value As SymbolTableRecord) As ObjectId
             If _db Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eNoDatabase")
             If String.IsNullOrEmpty(value._name) Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.InvalidInput, ErrorStatus), "eInvalidSymbolTableName")
-            ' A block named "*U" is anonymous: it takes the next free number, as the host names it.
-            If value._name.Equals("*U", StringComparison.OrdinalIgnoreCase) Then
+            ' A block named "*U", "*T" (a star and one letter) is anonymous: it takes the next free number, as the host names it.
+            If value._name.Length = 2 AndAlso value._name(0) = "*"c AndAlso Char.IsLetter(value._name(1)) Then
                 Dim n = 1
-                While Lookup("*U" & n) IsNot Nothing : n += 1 : End While
-                value._name = "*U" & n
+                While Lookup(value._name & n) IsNot Nothing : n += 1 : End While
+                value._name = value._name & n
             End If
             If Lookup(value._name) IsNot Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(CType(DbErr.DuplicateKey, ErrorStatus), "eDuplicateRecordName")
             Geo.Touch(Me)
