@@ -27,9 +27,16 @@ Public Module GenSystem
         Return String.Join("|", ExtDic.Select(Function(ExtKvp) ExtKvp.Value & " (*." & ExtKvp.Key & ")|*." & ExtKvp.Key))
     End Function
 
-    ''' <summary>Opens a file, folder or URL with the program the system associates with it.</summary>
+    ''' <summary>
+    ''' Opens a file, folder or URL with the program the system associates with it: on Unix with
+    ''' the desktop's opener, xdg-open, since Mono's shell start opens no document or URL there.
+    ''' </summary>
     Public Sub FileLaunch(ByVal FilNam As String)
-        Process.Start(New ProcessStartInfo(FilNam) With {.UseShellExecute = True})
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start(New ProcessStartInfo("xdg-open", """" & FilNam & """") With {.UseShellExecute = False})
+        Else
+            Process.Start(New ProcessStartInfo(FilNam) With {.UseShellExecute = True})
+        End If
     End Sub
 
     Public Sub SwapWith(ByRef Val1 As Double, ByRef Val2 As Double)

@@ -1486,7 +1486,60 @@ Public Module ImgCmdUtils
 
     End Sub
 
+    ''' <summary>
+    ''' This writes the selected images (the pick-first set when there is one) to a PDF file, one
+    ''' page for each image file, the page the size of the image (a pixel to a point).
+    ''' </summary>
     Public Sub PdfExport()
+
+        ' Set Dynamic Help
+        SupExtEditor.SetCommandHelp(SupExtEditor.ActEdt(), "")
+
+        If SupExtEditor.HasImages(SupExtEditor.ActEdt()) Then
+
+            ' Get images to export
+            Dim SetVal As New List(Of TypedValue)
+            SetVal.Add(New TypedValue(DxfCode.Start, "IMAGE"))
+            SupExtEditor.ActEdt().WriteMessage(vbLf & "DS> Select Images to Export ...")
+            Dim SelPrr As PromptSelectionResult = SupExtEditor.ActEdt().GetSelection(New SelectionFilter(SetVal.ToArray))
+            If SelPrr.Status <> PromptStatus.OK Then
+                SupExtEditor.EchoString(SupExtEditor.ActEdt(), "DS> No Images Selected !!!", True)
+                Exit Sub
+            End If
+
+            ' Each image file once, in selection order
+            Dim ImgFls As New List(Of String)
+            Using ActTra As Transaction = SupExtDatabase.ActDbs().TransactionManager.StartTransaction
+                For Each ImgOid As ObjectId In SelPrr.Value.GetObjectIds
+                    Dim ImgDef As RasterImageDef = CType(ImgOid.GetObject(OpenMode.ForRead), RasterImage).ImageDefId.GetObject(OpenMode.ForRead)
+                    If File.Exists(ImgDef.ActiveFileName) AndAlso Not ImgFls.Contains(ImgDef.ActiveFileName) Then ImgFls.Add(ImgDef.ActiveFileName)
+                Next ImgOid
+                ActTra.Commit()
+            End Using
+
+            ' Pick the PDF file, the last one is the default
+            Using PdfSav As New SaveFileDialog
+                PdfSav.Filter = "Portable Document Format (*.pdf)|*.pdf"
+                PdfSav.Title = "Export Images to PDF"
+                PdfSav.FileName = CStr(GenRegistry.RegGetValue("ToolPac", "ImgPdfExp", "PdfFil", ""))
+                If PdfSav.ShowDialog <> DialogResult.OK Then Exit Sub
+                GenRegistry.RegPutValue("ToolPac", "ImgPdfExp", "PdfFil", PdfSav.FileName)
+
+                ' One page per image, the picture filling it
+                Dim PdfDoc As New UglyToad.PdfPig.Writer.PdfDocumentBuilder
+                For Each ImgFil As String In ImgFls
+                    Using ImgBmp As Bitmap = GenImage.LoadByStream(ImgFil), PngStr As New MemoryStream
+                        ImgBmp.Save(PngStr, Imaging.ImageFormat.Png)
+                        PdfDoc.AddPage(ImgBmp.Width, ImgBmp.Height).AddPng(PngStr.ToArray, New UglyToad.PdfPig.Core.PdfRectangle(0, 0, ImgBmp.Width, ImgBmp.Height))
+                    End Using
+                Next ImgFil
+                File.WriteAllBytes(PdfSav.FileName, PdfDoc.Build())
+                SupExtEditor.EchoString(SupExtEditor.ActEdt(), "DS> Total of (" & ImgFls.Count.ToString & ") Images Exported to " & PdfSav.FileName, True)
+            End Using
+
+        Else
+            SupExtEditor.EchoString(SupExtEditor.ActEdt(), "DS> Current Drawing Contains No Images !!!", True)
+        End If
 
     End Sub
 

@@ -1,11 +1,9 @@
 Imports System.Drawing.Imaging
 Imports System.IO
-Imports System.Runtime.Serialization
 Imports System.Text
 
 ''' <summary>
-''' Shows and edits the text (ASCII) EXIF tags of an image file; Save writes the changed values into the file as
-''' image property items, in the file's own format.
+''' Shows and edits the text (ASCII) EXIF tags of an image file; Save writes the values into the file's EXIF.
 ''' </summary>
 Public Class ImgExifEditor
     Private ReadOnly TagIds As New Dictionary(Of String, Integer) From {{"Description", &H10E}, {"Make", &H10F}, {"Model", &H110},
@@ -36,22 +34,18 @@ Public Class ImgExifEditor
         End Using
     End Sub
 
+    ''' <summary>Each tag goes into the file's first EXIF directory (an empty value removes it); the picture is not re-encoded.</summary>
     Private Sub Accept_Click(sender As Object, e As EventArgs) Handles Accept.Click
         If Not File.Exists(SrcFil.Text) Then MsgBox("Image File Missing!", MsgBoxStyle.Exclamation, Text) : Exit Sub
-        Dim MemStr As New MemoryStream
-        Using SrcImg As Image = Image.FromFile(SrcFil.Text)
+        Using ImgFil As TagLib.File = TagLib.File.Create(SrcFil.Text)
+            Dim ExfTag As TagLib.IFD.IFDTag = ImgFil.GetTag(TagLib.TagTypes.TiffIFD, True)
             For Each TagRow As DataGridViewRow In TagGrd.Rows
-                ' PropertyItem has no public constructor, so a blank one is made and filled.
-                Dim PrpItm As PropertyItem = FormatterServices.GetUninitializedObject(GetType(PropertyItem))
-                PrpItm.Id = TagIds(CStr(TagRow.Cells(0).Value))
-                PrpItm.Type = 2
-                PrpItm.Value = Encoding.ASCII.GetBytes(Convert.ToString(TagRow.Cells(1).Value) & ChrW(0))
-                PrpItm.Len = PrpItm.Value.Length
-                SrcImg.SetPropertyItem(PrpItm)
+                Dim TagId As UShort = TagIds(CStr(TagRow.Cells(0).Value))
+                Dim TagVal As String = Convert.ToString(TagRow.Cells(1).Value)
+                If TagVal = "" Then ExfTag.Structure.RemoveTag(0, TagId) Else ExfTag.Structure.SetEntry(0, New TagLib.IFD.Entries.StringIFDEntry(TagId, TagVal))
             Next
-            SrcImg.Save(MemStr, SrcImg.RawFormat)
+            ImgFil.Save()
         End Using
-        File.WriteAllBytes(SrcFil.Text, MemStr.ToArray)
         ResMsg.Text = "Tags Saved"
     End Sub
 

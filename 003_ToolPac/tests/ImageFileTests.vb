@@ -344,6 +344,30 @@ Public Class ImageFileTests
     End Sub
 
     <Fact>
+    Public Sub PdfExport_APageOfItsSizeForEachSelectedImage_NoneSelectedWritesNothing()
+        Dim a = Attach(Pic("exp1.png", 4, 2, True), 0, 0, 4, 2), b = Attach(Pic("exp2.png", 3, 5), 10, 0, 3, 5)
+        Dim pdf = Path.Combine(Dir, "out.pdf")
+        File.Delete(pdf)
+        Answer = Function(f)
+                     If Not f.GetType.FullName.Contains("CommonDialog") Then Return False
+                     f.Controls.OfType(Of ComboBox).First(Function(c) c.Text = "").Text = pdf
+                     Press(f, "Save")
+                     Return True
+                 End Function
+        Assert.Contains("DS> No Images Selected !!!", Run("ImgPdfExp", ""))
+        Assert.False(File.Exists(pdf))
+        Assert.Contains("DS> Total of (2) Images Exported to " & pdf, Run("ImgPdfExp", a & " " & b))
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(pdf)
+            Assert.Equal({"4x2 4x2", "3x5 3x5"}, doc.GetPages.Select(Function(p) $"{p.Width}x{p.Height} " & String.Join(",", p.GetImages.Select(Function(i) $"{i.WidthInSamples}x{i.HeightInSamples}"))))
+            Dim png As Byte() = Nothing
+            Assert.True(doc.GetPage(1).GetImages.Single.TryGetPng(png))
+            Using bmp As New Bitmap(New MemoryStream(png))
+                Assert.Equal({Color.Red.ToArgb, Color.Blue.ToArgb}, {bmp.GetPixel(0, 0).ToArgb, bmp.GetPixel(3, 1).ToArgb})
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CharExtract_ReadsTheWindowAndPlacesTheText()
         Dim f = Path.Combine(Dir, "ocr.png")
         Using b As New Bitmap(400, 100), g = Graphics.FromImage(b), fnt As New Font("DejaVu Sans", 36)

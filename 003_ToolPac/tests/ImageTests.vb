@@ -354,18 +354,26 @@ Public Class ImageTests
     End Sub
 
     <Fact>
-    Public Sub ImgExiEdt_ShowsTheTextTagsOfTheFile()
+    Public Sub ImgExiEdt_ShowsTheTextTagsOfTheFile_SaveWritesThemIntoIt()
         Dim jpg = Pic("exif.jpg", 8, 8), raw = File.ReadAllBytes(jpg), shown = ""
         ' An EXIF segment after the start of the JPEG, with one tag: ImageDescription "hello".
         Dim app As Byte() = {&HFF, &HE1, 0, 40, 69, 120, 105, 102, 0, 0, 73, 73, 42, 0, 8, 0, 0, 0, 1, 0, 14, 1, 2, 0, 6, 0, 0, 0, 26, 0, 0, 0, 0, 0, 0, 0, 104, 101, 108, 108, 111, 0}
         File.WriteAllBytes(jpg, raw.Take(2).Concat(app).Concat(raw.Skip(2)).ToArray)
+        Dim grd = Function(f As Form) CType(C(f, "TagGrd"), DataGridView)
         Dim out = Dlg(Of ImgExifEditor)("ImgExiEdt", Sub(f)
             C(f, "SrcFil").Text = jpg
-            shown = String.Join("|", CType(C(f, "TagGrd"), DataGridView).Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value & "=" & r.Cells(1).Value))
+            shown = String.Join("|", grd(f).Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value & "=" & r.Cells(1).Value))
+            grd(f)(1, 5).Value = "Me"
             Press(f, "Save")
         End Sub)
         Assert.Equal("Description=hello|Make=|Model=|Software=|Date Time=|Artist=|Copyright=", shown)
         Assert.StartsWith("Tags Saved", out)
+        ' opened again: the kept tag and the new one, read from the file
+        Dlg(Of ImgExifEditor)("ImgExiEdt", Sub(f)
+            C(f, "SrcFil").Text = jpg
+            shown = String.Join("|", grd(f).Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value & "=" & r.Cells(1).Value))
+        End Sub)
+        Assert.Equal("Description=hello|Make=|Model=|Software=|Date Time=|Artist=Me|Copyright=", shown)
     End Sub
 
     <Fact>

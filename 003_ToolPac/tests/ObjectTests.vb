@@ -201,8 +201,9 @@ Public Class ObjectTests
     End Sub
 
     <Fact>
-    Public Sub ObjHypEdt_SetsShowsAndRemovesTheLink_ObjHypOpnHasNoProgramToOpenIt()
+    Public Sub ObjHypEdt_SetsShowsAndRemovesTheLink_ObjHypOpnHandsItToTheDesktopOpener()
         Dim h = Add(Ln(0, 0, 1, 0), Ci(0, 0, 1))
+        Dim doc = Path.Combine(Path.GetTempPath(), "spec " & Guid.NewGuid.ToString("N") & ".txt")
         Dim link = Function(n As String) Function(f As Form)
             Press(f, "Select")
             C(f, "HypNam").Text = n
@@ -210,13 +211,27 @@ Public Class ObjectTests
             Press(f, "OK")
             Return True
         End Function
-        Answer = link("http://example.invalid/a")
+        Answer = link(doc)
         Run("ObjHypEdt", h(0) & " " & h(1))
         Dim hl = All(Of Circle)().Single.Hyperlinks
-        Assert.Equal({"http://example.invalid/a", "Spec"}, {hl(0).Name, hl(0).Description})
-        Dim out = Run("ObjHypOpn", h(1))
-        Assert.Contains("DS> [http://example.invalid/a]", out)
-        Assert.Contains("Cannot find the specified file", out)
+        Assert.Equal({doc, "Spec"}, {hl(0).Name, hl(0).Description})
+        ' an xdg-open first on the PATH that notes what it was given
+        Dim bin = Directory.CreateDirectory(doc & ".bin").FullName, was = Environment.GetEnvironmentVariable("PATH")
+        File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$@"" > """ & bin & "/given""" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(bin, "xdg-open") & """").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & was)
+        Try
+            Assert.Contains("DS> [" & doc & "]", Run("ObjHypOpn", h(1)))
+            Dim given = Path.Combine(bin, "given")
+            For i = 1 To 100
+                If File.Exists(given) AndAlso File.ReadAllText(given) <> "" Then Exit For
+                Threading.Thread.Sleep(50)
+            Next
+            Assert.Equal(doc, File.ReadAllText(given).TrimEnd())
+        Finally
+            Environment.SetEnvironmentVariable("PATH", was)
+            Directory.Delete(bin, True)
+        End Try
         Answer = link("")
         Run("ObjHypEdt", h(0))
         Assert.Equal({0, 1}, {All(Of Line)().Single.Hyperlinks.Count, All(Of Circle)().Single.Hyperlinks.Count})
