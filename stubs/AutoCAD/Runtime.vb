@@ -178,10 +178,13 @@ Namespace Autodesk.AutoCAD.Runtime
             {"DimStyleTable", "TABLE"}, {"RegAppTable", "TABLE"}, {"UcsTable", "TABLE"}, {"ViewTable", "TABLE"},
             {"ViewportTable", "TABLE"}}
 
+        Private Shared ReadOnly HostNames As New Dictionary(Of String, String) From {{"DBText", "AcDbText"}, {"AttributeReference", "AcDbAttribute"},
+            {"LineAngularDimension2", "AcDb2LineAngularDimension"}, {"Point3AngularDimension", "AcDb3PointAngularDimension"}}
+
         Private Sub New(t As Type)
             Type = t
             ' The host's own class names where they differ from the .NET type's.
-            _name = If(t.Name = "DBText", "AcDbText", If(t.Name = "AttributeReference", "AcDbAttribute", "AcDb" & t.Name))
+            If Not HostNames.TryGetValue(t.Name, _name) Then _name = "AcDb" & t.Name
             Dim d As String = Nothing
             If Not DxfNames.TryGetValue(t.Name, d) Then d = t.Name.ToUpperInvariant()
             _dxf = d
