@@ -12,6 +12,7 @@ Public Class update
 
     Private PrcAct As Boolean = False
     Private IsDone As Boolean = False
+    Private DwnErr As Exception = Nothing
 
     Private WithEvents WebCli As New WebClient
 
@@ -47,6 +48,7 @@ Public Class update
     Private Sub DownloadCompleteCallback(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         CurBar.Value = 100
         DoEvents()
+        DwnErr = e.Error
         IsDone = True
     End Sub
 
@@ -472,7 +474,7 @@ Public Class update
                 Do While Not IsDone
                     DoEvents()
                 Loop
-                RetVal = True
+                RetVal = (DwnErr Is Nothing)
             Catch tmpEx As Exception
                 Dim ExpVal As Exception = tmpEx
                 Dim wpNow As New WebProxy
@@ -526,7 +528,7 @@ Public Class update
         SrcFol = ""
         If LicStr.Length > 0 Then
             If SrcLoc.Text = "server.alremex.com" Then
-                UpdStr = "http://www.alremex.com/patches/"
+                UpdStr = "https://www.alremex.com/patches/"
                 AppStr = LicStr.Substring(0, 2)
                 If AppStr = "CT" Then
                     UpdStr = UpdStr & "c3dtools"

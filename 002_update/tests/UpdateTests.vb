@@ -88,7 +88,7 @@ Public Class UpdateTests
                      End Sub)
     End Sub
 
-    ' serves the source folder over http on 127.0.0.1 (any path: by its last part), also as the proxy for other hosts
+    ' serves the source folder over http on 127.0.0.1 (any path: by its last part), also for the web location's https address
     Private Function Serve(delay As Integer) As HttpListener
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
         probe.Start()
@@ -116,10 +116,19 @@ Public Class UpdateTests
                                         c.Response.Close()
                                     Loop
                                 End Sub)
-        WebRequest.DefaultWebProxy = New WebProxy($"http://127.0.0.1:{port}/")
+        ToLocal.Port = port
+        WebRequest.RegisterPrefix("https://www.alremex.com/", New ToLocal)
         Registry.SetValue(RegKey, "UpdLoc", $"http://127.0.0.1:{port}/")
         Return web
     End Function
+
+    Private Class ToLocal
+        Implements IWebRequestCreate
+        Public Shared Port As Integer
+        Public Function Create(uri As Uri) As WebRequest Implements IWebRequestCreate.Create
+            Return WebRequest.Create($"http://127.0.0.1:{Port}{uri.PathAndQuery}")
+        End Function
+    End Class
 
     <Fact> Public Sub StartWithoutLicencePromptsThenEnds()
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.Tests.exe") & """")
@@ -203,6 +212,23 @@ Public Class UpdateTests
         Assert.Equal(Stamp, File.GetLastWriteTime(Path.Combine(Tar, "new.txt")))
         Assert.False(File.Exists(Path.Combine(Tar, "gone.txt")))
         Assert.False(File.Exists(Path.Combine(Tar, "lost.txt")))
+    End Sub
+
+    <Fact> Public Sub AFailedWebDownloadIsLeftOutOfTheZip()
+        Offer("new.txt") : Offer("lost.txt", missing:=True)
+        Dim zip As String = Path.Combine(Src, "out.zip")
+        Harness.Answer = Function(d)
+                             If d.Text <> "Designate Zip File" Then Return False
+                             Harness.Find(d, Function(c) TypeOf c Is ComboBox AndAlso c.Text = "").Text = zip
+                             Harness.Press(d, "Save")
+                             Return True
+                         End Function
+        Using web As HttpListener = Serve(0)
+            Run(Sub(f) Click(f, "GetZip"))
+        End Using
+        Using z As ZipArchive = ZipFile.OpenRead(zip)
+            Assert.Equal({"(upd)new.txt.gz", "update.dat"}, z.Entries.Select(Function(e) e.FullName).OrderBy(Function(n) n).ToArray)
+        End Using
     End Sub
 
     <Fact> Public Sub StopEndsARun()
