@@ -28,11 +28,10 @@ Public Class AcdDwgDetails
             Me.FilVer.Text = DwgAllDat.VerInf.VerStr
 
             Me.FilSiz.Text = Format(DwgAllDat.FilInf.Length / 1024, "###,###,###") & "KB"
-            ' This expects the date and the time of LastWriteTime to be separated by a space, with
-            ' the date first.
+            ' This expects the date of LastWriteTime to come first and end at the first space.
             Dim DatTim() As String = DwgAllDat.FilInf.LastWriteTime.ToString.Split(" ")
             Me.FilDat.Text = DatTim(0)
-            Me.FilTim.Text = DatTim(1)
+            Me.FilTim.Text = DwgAllDat.FilInf.LastWriteTime.ToLongTimeString
             Me.SumTit.Text = DwgAllDat.SumInf.Title
             Me.SumSub.Text = DwgAllDat.SumInf.Subject
             Me.SumAut.Text = DwgAllDat.SumInf.Author

@@ -569,7 +569,7 @@ Public Module AnnCmdUtils
                 Else
 
                     Dim MT As MText = CallByName(Ent, "MText", CallType.Get)
-                    AnnotationList.Add("*" & MT.Handle.Value & "*")
+                    AnnotationList.Add("*" & Ent.Handle.Value & "*")
                     AnnotationList.Add(MT.Text)
 
                 End If
@@ -635,12 +635,12 @@ Public Module AnnCmdUtils
         Dim CurrentHandle As Integer = 0
         Dim CurrentString As String = ""
         Dim TextList As New Dictionary(Of Integer, String)
-        ' A line that starts and ends with an asterisk is always taken as a handle marker, never
+        ' A line that is a number between asterisks is always taken as a handle marker, never
         ' as text. Lines before the first marker are ignored because CurrentHandle is still 0.
         For Each Text As String In TextStream
 
             ' See if this is a handle.
-            If Text.StartsWith("*") AndAlso Text.EndsWith("*") Then
+            If Text.Length > 1 AndAlso Text.StartsWith("*") AndAlso Text.EndsWith("*") AndAlso IsNumeric(Text.Substring(1, Text.Length - 2)) Then
 
                 ' Store text collected for previous handle.
                 If CurrentHandle > 0 AndAlso IsValid(CurrentString) Then
@@ -741,6 +741,7 @@ Public Module AnnCmdUtils
 
                         Using MT As MText = CallByName(Ent, "MText", CallType.Get)
                             MT.Contents = Value
+                            CallByName(Ent, "MText", CallType.Let, MT)
                         End Using
 
                     End If

@@ -676,6 +676,7 @@ Public Module DrawCmdUtils
         pntPmt.DefaultValue = CInt(IIf(keyInd <= dicFields.Count, keyInd, 1))
         Dim pirSel As PromptIntegerResult = SupExtEditor.ActEdt().GetInteger(pntPmt)
         If pirSel.Status <> PromptStatus.OK Then Exit Sub
+        If pirSel.Value < 0 OrElse pirSel.Value > dicFields.Count Then Exit Sub
 
         If pirSel.Value = 0 Then
             ' add a new one
@@ -1081,34 +1082,33 @@ Public Module DrawCmdUtils
                                                         ' process based on line type
                                                         Select Case typ
                                                             ' Angled uses one apex half a gap off the midpoint.
-                                                            ' Its keys grow by chord lengths from the first
-                                                            ' break point, so with gap 2 the keys are 39, about
-                                                            ' 40.41 and about 41.83.
+                                                            ' Its keys stay within the gap, so with gap 2 the
+                                                            ' keys are 39, 40 and 41.
                                                             Case "Angled"
                                                                 Dim prvVtx As Vertex3d = New Vertex3d(brkPt1, 0)
                                                                 curSrt.Add(prvDst, prvVtx)
                                                                 Dim ctlVtx As Point3d = SupExtPoint3d.HalfWayTo(brkPt1, brkPt2)
                                                                 ctlVtx = ExtMath.PntPolar(ctlVtx, segAng + dblAng, gap * 0.5, Double.MinValue)
-                                                                incDst += brkPt1.DistanceTo(ctlVtx)
+                                                                incDst += gap * 0.5
                                                                 curSrt.Add(incDst, New Vertex3d(ctlVtx))
-                                                                incDst += ctlVtx.DistanceTo(brkPt2)
+                                                                incDst += gap * 0.5
                                                                 Dim nxtVtx As Vertex3d = New Vertex3d(brkPt2, 0)
                                                                 curSrt.Add(incDst, nxtVtx)
 
                                                             ' Boxed uses two corners half a gap off the line,
                                                             ' one above each break point. With gap 2 starting at
-                                                            ' 39 the keys are 39, 40, 42 and 43, one per vertex
-                                                            ' in drawing order.
+                                                            ' 39 the keys are 39, 39.5, 40.5 and 41, one per
+                                                            ' vertex in drawing order.
                                                             Case "Boxed"
                                                                 Dim prvVtx As Vertex3d = New Vertex3d(brkPt1, 0)
                                                                 curSrt.Add(prvDst, prvVtx)
-                                                                incDst += gap * 0.5
+                                                                incDst += gap * 0.25
                                                                 Dim ctlVtx As Point3d = ExtMath.PntPolar(brkPt1, segAng + dblAng, gap * 0.5, Double.MinValue)
                                                                 curSrt.Add(incDst, New Vertex3d(ctlVtx))
-                                                                incDst += gap
+                                                                incDst += gap * 0.5
                                                                 ctlVtx = ExtMath.PntPolar(brkPt2, segAng + dblAng, gap * 0.5, Double.MinValue)
                                                                 curSrt.Add(incDst, New Vertex3d(ctlVtx))
-                                                                incDst += gap * 0.5
+                                                                incDst += gap * 0.25
                                                                 Dim nxtVtx As Vertex3d = New Vertex3d(brkPt2, 0)
                                                                 curSrt.Add(incDst, nxtVtx)
 

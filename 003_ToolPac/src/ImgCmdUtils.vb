@@ -1034,6 +1034,7 @@ Public Module ImgCmdUtils
                     ' Process remaining images
                     For Each DefObj As RasterImage In RefImg
 
+                        DefObj.UpgradeOpen()
                         Dim RasDef As RasterImageDef = DefObj.ImageDefId.GetObject(OpenMode.ForWrite)
                         ' MerOid holds every tile absorbed in either pass. Those tiles are erased,
                         ' and every other accepted tile is resized to its accumulated width and
@@ -2586,7 +2587,7 @@ Public Module ImgCmdUtils
     Private Function CompImgInd(ByVal ImgOne As ImgIndType, ByVal ImgTwo As ImgIndType) As Integer
         If GenDouble.FuzzEqual(ImgOne.InsPnt.Y, ImgTwo.InsPnt.Y, 0.5) AndAlso GenDouble.FuzzEqual(ImgOne.InsPnt.X, ImgTwo.InsPnt.X, 0.5) Then
             Return 0
-        ElseIf ImgOne.InsPnt.Y > ImgTwo.InsPnt.Y Then
+        ElseIf Not GenDouble.FuzzEqual(ImgOne.InsPnt.Y, ImgTwo.InsPnt.Y, 0.5) AndAlso ImgOne.InsPnt.Y > ImgTwo.InsPnt.Y Then
             Return -1
         ElseIf GenDouble.FuzzEqual(ImgOne.InsPnt.Y, ImgTwo.InsPnt.Y, 0.5) AndAlso ImgOne.InsPnt.X < ImgTwo.InsPnt.X Then
             Return -1

@@ -18,7 +18,7 @@ Public Class ImgEditorObj : Implements IDisposable
     Private _GraSys As Graphics
     Private _GraPen As Pen
     Private _Disposed As Boolean = False
-    Private _PenCol As Color
+    Private _PenCol As Color = Color.Black
     Private _PenWid As Single = 1.0F
     Private ValFilTyp As New List(Of String)({".BMP", ".GIF", ".JPG", ".PNG", ".TIF"})
     Private _ValImg As Boolean = False
@@ -332,8 +332,8 @@ Public Class ImgEditorObj : Implements IDisposable
     Protected Overridable Sub Dispose(Disposing As Boolean)
         If Not _Disposed Then
             If Disposing Then
-                _GraPen.Dispose()
-                _GraSys.Dispose()
+                _GraPen?.Dispose()
+                _GraSys?.Dispose()
                 _WrkBmp.Dispose()
                 ' Both were opened through GetObject in the constructor and are disposed here
                 ' along with the drawing resources.

@@ -267,7 +267,7 @@ Partial Public Module ObjCmdUtils
                                                         If Not VetxId.IsErased Then
                                                             Dim Vert2d As Vertex2d = VetxId.GetObject(OpenMode.ForRead)
                                                             Bulges.Add(Vert2d.Bulge)
-                                                            Points.Add(Vert2d.Position)
+                                                            Points.Add(Pline2d.VertexPosition(Vert2d))
                                                         End If
                                                     Next
 

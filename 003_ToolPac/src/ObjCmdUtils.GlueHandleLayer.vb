@@ -35,6 +35,7 @@ Partial Public Module ObjCmdUtils
                 ' collects every endpoint coordinate along that row or column.
                 Dim oGrdH As New Dictionary(Of Double, List(Of Double))
                 Dim oGrdV As New Dictionary(Of Double, List(Of Double))
+                Dim oGrdIds As New List(Of ObjectId)
                 Using Tr As Transaction = ActDbs.TransactionManager.StartTransaction
                     For Each oId As ObjectId In pSr.Value.GetObjectIds
                         Dim oLin As Line = oId.GetObject(OpenMode.ForRead)
@@ -44,6 +45,7 @@ Partial Public Module ObjCmdUtils
                             ' Each merge key is rounded to 8 decimals so that lines whose Y
                             ' differs only past that precision fall on the same row.
                             Case cSeg.IsHorz(5)
+                                oGrdIds.Add(oId)
                                 iDbl = RoundTo(oLin.StartPoint.Y, 8)
                                 If oGrdH.ContainsKey(iDbl) = False Then
                                     Call oGrdH.Add(iDbl, New List(Of Double)({RoundTo(oLin.StartPoint.X, 8), RoundTo(oLin.EndPoint.X, 8)}))
@@ -52,6 +54,7 @@ Partial Public Module ObjCmdUtils
                                     Call oGrdH(iDbl).Add(oLin.EndPoint.X)
                                 End If
                             Case cSeg.IsVert(5)
+                                oGrdIds.Add(oId)
                                 iDbl = RoundTo(oLin.StartPoint.X, 8)
                                 If oGrdV.ContainsKey(iDbl) = False Then
                                     Call oGrdV.Add(iDbl, New List(Of Double)({RoundTo(oLin.StartPoint.Y, 8), RoundTo(oLin.EndPoint.Y, 8)}))
@@ -62,9 +65,9 @@ Partial Public Module ObjCmdUtils
                         End Select
                     Next
 
-                    ' Erasing and redrawing happen in one transaction, so nothing changes in the
-                    ' drawing unless the commit is reached.
-                    Call ObjectErase(ActDbs, pSr.Value.GetObjectIds)
+                    ' Only the grouped lines are erased and redrawn. Erasing and redrawing happen in
+                    ' one transaction, so nothing changes in the drawing unless the commit is reached.
+                    Call ObjectErase(ActDbs, oGrdIds)
 
                     For Each cKvp As KeyValuePair(Of Double, List(Of Double)) In oGrdH
                         ' The merged line runs from the smallest to the largest collected
@@ -319,8 +322,9 @@ Partial Public Module ObjCmdUtils
             For Each oId As ObjectId In oIds
                 Dim oEnt As Entity = Tr.GetObject(oId, OpenMode.ForWrite)
                 ' The layer name is the prefix followed by the colour index as three digits. For
-                ' example, prefix "C-" with colour 7 gives "C-007", ByLayer gives "C-256" and
-                ' ByBlock gives "C-000".
+                ' example, prefix "C-" with colour 7 gives "C-007". ByLayer takes its layer's colour
+                ' first, and ByBlock gives "C-000".
+                If oEnt.ColorIndex = 256 Then oEnt.ColorIndex = CType(Tr.GetObject(oEnt.LayerId, OpenMode.ForRead), LayerTableRecord).Color.ColorIndex
                 Dim sLay As String = pSr2.StringResult & oEnt.ColorIndex.ToString("000")
                 ' A new layer is created with the entity's colour, so the layer carries the colour
                 ' the entity had.

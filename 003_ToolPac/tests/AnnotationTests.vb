@@ -111,13 +111,13 @@ Public Class AnnotationTests
 
     <Fact>
     Public Sub AnnHndCpy_AnnHndPst_RoundTrip()
-        Dim h = Add(M("first"), D("second"))
-        Assert.Contains("(4) Annotation Objects Copied", Run("AnnHndCpy", "Normal", h(0) & " " & h(1)))
+        Dim h = Add(M("first"), D("second"), New MLeader With {.MText = M("third")})
+        Assert.Contains("(6) Annotation Objects Copied", Run("AnnHndCpy", "Normal", String.Join(" ", h)))
         Dim s = Clip()
         Assert.StartsWith("*" & Convert.ToInt64(h(0), 16) & "*" & vbCrLf & "first" & vbCrLf, s)
-        OnUi(Sub() Clipboard.SetText(s.Replace("first", "one" & vbCrLf & "two").Replace("second", "2nd")))
+        OnUi(Sub() Clipboard.SetText(s.Replace("first", "one" & vbCrLf & "two").Replace("second", "2nd").Replace("third", "3rd")))
         Assert.Contains("(0) Errors", Run("AnnHndPst"))
-        Assert.Equal({"one\Ptwo", "2nd"}, Txt())
+        Assert.Equal({"one\Ptwo", "2nd", "3rd"}, Txt())
     End Sub
 
     <Fact>
@@ -304,9 +304,11 @@ Public Class AnnotationTests
     Public Sub AnnHndPst_BadHandlesAndTables()
         Dim tb As New Table
         tb.SetSize(1, 2)
-        Dim v = Convert.ToInt64(Add(tb)(0), 16)
-        OnUi(Sub() Clipboard.SetText("*99999*" & vbCr & "x" & vbCr & "*" & v & "*" & vbCr & "a | b"))
+        Dim v = Convert.ToInt64(Add(tb)(0), 16), mt = Convert.ToInt64(Add(M("m"))(0), 16)
+        ' lines of asterisks that hold no number are text
+        OnUi(Sub() Clipboard.SetText("*99999*" & vbCr & "x" & vbCr & "*" & v & "*" & vbCr & "a | b" & vbCr & "*" & mt & "*" & vbCr & "*" & vbCr & "*note*"))
         Assert.Contains("(1) Errors", Run("AnnHndPst"))
+        Assert.Equal("*\P*note*", All(Of MText)()(0).Contents)
         Dim c = All(Of Table)()(0).Cells
         Assert.Equal({"a", "b"}, {c(0, 0).TextString, c(0, 1).TextString})
     End Sub

@@ -135,6 +135,7 @@ Public Class DrawTests
         Assert.Equal("5", m.Text)
         Assert.Equal(P(9, 9), m.Location)
         Assert.Contains("<2>", Run("DrwLabPrp", "*Cancel*"))
+        Assert.DoesNotContain("Unhandled exception", Run("DrwLabPrp", "99"))
         Assert.Equal("%<\AcObjProp Object(%<\_ObjId OBJECTID>%).Area>%", Reg("AppFldLst", "Area"))
     End Sub
 

@@ -444,10 +444,17 @@ Public Class DwgTests
                 Dim lst = CType(C(f, "SrcRes"), ListBox)
                 res = lst.Items.Cast(Of String).ToArray
                 lst.SelectedIndex = 0
+                ' the details show an afternoon time with its marker
+                File.SetLastWriteTime(a, New Date(2024, 5, 1, 15, 30, 0))
+                Dim cul = Threading.Thread.CurrentThread.CurrentCulture
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+                Click(f, "ShoDet")
+                Threading.Thread.CurrentThread.CurrentCulture = cul
                 CType(C(f, "OpnExi"), CheckBox).Checked = True
                 Click(f, "Cancel")
             End Sub)
         Assert.Contains("No Search String Specified", out)
+        Assert.Contains(Seen, Function(s) s.StartsWith("Drawing Details") AndAlso s.Contains("3:30:00 PM Time:"))
         Assert.Equal({a}, res)
         Assert.Equal(a, Application.DocumentManager.MdiActiveDocument.Name)
     End Sub

@@ -174,6 +174,13 @@ Public Class ImageTests
         Assert.False(File.Exists(r))
         Run("ImgAliFlt", "20,0", "30,0", "20,0", "20,10", "No", Att(Pic("conr.png", 10, 10), 20, 0, 10))
         Assert.Contains("Rotation or File Type Error", Run("ImgConMul", "ALL", ""))
+        ' the right tile drawn first and a little higher: the row still merges from the left
+        Fresh()
+        l = Pic("conl.png", 10, 10) : r = Pic("conr.png", 10, 10, Color.Yellow)
+        Att(r, 10, 0.3, 10)
+        Att(l, 0, 0, 10)
+        Run("ImgConMul", "ALL", "0.4")
+        Assert.Equal(Color.Yellow.ToArgb, Px(l, 15, 5))
     End Sub
 
     <Fact>
@@ -197,6 +204,10 @@ Public Class ImageTests
         Run("ImgEraAre", Add(Sq(2, 2, 8, 8))(0))
         Dim f = FileOf(Img.Single)
         Assert.Equal({Color.White.ToArgb, Color.Blue.ToArgb}, {Px(f, 50, 50), Px(f, 5, 50)})
+        ' a file type the editor does not load is left as it is
+        Fresh()
+        Att(Pic("era.jpeg", 10, 10), 0, 0, 10)
+        Assert.DoesNotContain("Unhandled exception", Run("ImgEraAre", Add(Sq(2, 2, 8, 8))(0)))
     End Sub
 
     <Fact>

@@ -16,9 +16,10 @@ Public Class LeaderTests
         Return String.Join(" ", Enumerable.Range(0, p.NumberOfVertices).Select(Function(i) p.GetPoint3dAt(i).X & "," & p.GetPoint3dAt(i).Y))
     End Function
 
-    Private Function Pln(x0 As Double, y0 As Double, x1 As Double, y1 As Double) As Polyline
+    Private Function Pln(x0 As Double, y0 As Double, x1 As Double, y1 As Double, Optional xMid As Double = Double.NaN) As Polyline
         Dim p As New Polyline
         p.AddVertexAt(0, New Point2d(x0, y0), 0, 0, 0) : p.AddVertexAt(1, New Point2d(x1, y1), 0, 0, 0)
+        If Not Double.IsNaN(xMid) Then p.AddVertexAt(1, New Point2d(xMid, y0), 0, 0, 0)
         Return p
     End Function
 
@@ -89,9 +90,10 @@ Public Class LeaderTests
 
     <Fact>
     Public Sub LinJmp_BoxedJumpAtTheCrossing_SettingsKept()
-        Dim h = Add(Pln(0, 0, 20, 0), Pln(10, -5, 10, 5))
+        ' a vertex just past the gap end stays after it
+        Dim h = Add(Pln(0, 0, 20, 0, 11.5), Pln(10, -5, 10, 5))
         Run("DrwLinJmp", "Gap", "2", "Style", "Boxed", "Begin", h(0), h(1))
-        Assert.Equal("0,0 9,0 9,1 11,1 11,0 20,0", Pts(All(Of Polyline)()(0)))
+        Assert.Equal("0,0 9,0 9,1 11,1 11,0 11.5,0 20,0", Pts(All(Of Polyline)()(0)))
         Assert.Equal("2", Reg("DrwLinJmp", "GapDis"))
         Assert.Equal("Boxed", Reg("DrwLinJmp", "StyTyp"))
     End Sub
@@ -102,9 +104,9 @@ Public Class LeaderTests
         Run("DrwLinJmp", "Gap", "2", "Style", "None", "Begin", h(0), h(1))
         Assert.Equal({"10,-5 10,5", "0,0 9,0", "11,0 20,0"}, All(Of Polyline)().Select(AddressOf Pts))
         Fresh()
-        h = Add(Pln(0, 0, 20, 0), Pln(10, -5, 10, 5))
+        h = Add(Pln(0, 0, 20, 0, 11.2), Pln(10, -5, 10, 5))
         Run("DrwLinJmp", "Gap", "2", "Reverse", "Style", "Angled", "Begin", h(0), h(1))
-        Assert.Equal("0,0 9,0 10,-1 11,0 20,0", Pts(All(Of Polyline)()(0)))
+        Assert.Equal("0,0 9,0 10,-1 11,0 11.2,0 20,0", Pts(All(Of Polyline)()(0)))
         Assert.Equal("True", Reg("DrwLinJmp", "ResRev"))
     End Sub
 

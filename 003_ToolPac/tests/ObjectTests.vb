@@ -171,11 +171,11 @@ Public Class ObjectTests
 
     <Fact>
     Public Sub ObjGluLin_GridJoinsEachRow_PairJoinsTheFarEnds()
-        Run("ObjGluLin", "Grid", String.Join(" ", Add(Ln(0, 0, 4, 0), Ln(6, 0, 10, 0), Ln(0, 5, 0, 8))))
-        Assert.Equal({"(0,0,0) (10,0,0)", "(0,5,0) (0,8,0)"}, Ends())
+        Run("ObjGluLin", "Grid", String.Join(" ", Add(Ln(0, 0, 4, 0), Ln(6, 0, 10, 0), Ln(0, 5, 0, 8), Ln(20, 20, 23, 24))))
+        Assert.Equal({"(0,0,0) (10,0,0)", "(0,5,0) (0,8,0)", "(20,20,0) (23,24,0)"}, Ends())
         Dim k = Add(Ln(0, 20, 4, 20), Ln(10, 20, 6, 20))
         Run("ObjGluLin", "Pair", k(0), k(1))
-        Assert.Equal({"(0,0,0) (10,0,0)", "(0,20,0) (10,20,0)", "(0,5,0) (0,8,0)"}, Ends())
+        Assert.Equal({"(0,0,0) (10,0,0)", "(0,20,0) (10,20,0)", "(0,5,0) (0,8,0)", "(20,20,0) (23,24,0)"}, Ends())
     End Sub
 
     <Fact>
@@ -251,9 +251,14 @@ Public Class ObjectTests
 
     <Fact>
     Public Sub ObjLayCol_LayerNamedForTheColour_BadPrefixRefused()
-        Dim h = Add(New Line(P(0, 0), P(4, 0)) With {.ColorIndex = 3}, Ln(0, 1, 4, 1))
+        Using tr = Db.TransactionManager.StartTransaction()
+            ToolPac.SupExtDatabase.LayerAdd(Db, "Red", 1)
+            tr.Commit()
+        End Using
+        ' a line ByLayer on a red layer goes to the red layer C-001
+        Dim h = Add(New Line(P(0, 0), P(4, 0)) With {.ColorIndex = 3}, New Line(P(0, 1), P(4, 1)) With {.Layer = "Red"})
         Run("ObjLayCol", String.Join(" ", h), "C-")
-        Assert.Equal({"C-003 256", "C-256 256"}, All(Of Line)().Select(Function(l) l.Layer & " " & l.ColorIndex))
+        Assert.Equal({"C-003 256", "C-001 256"}, All(Of Line)().Select(Function(l) l.Layer & " " & l.ColorIndex))
         Assert.Contains("Invalid Character in Specified Prefix", Run("ObjLayCol", h(0), "A*"))
         Assert.Equal("C-003", All(Of Line)()(0).Layer)
     End Sub

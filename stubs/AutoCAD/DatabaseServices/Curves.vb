@@ -1743,6 +1743,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return DirectCast(v, Vertex2d)._position
         End Function
 
+        Public Function VertexPosition(vertex As Vertex2d) As Point3d
+            Return PositionOf(vertex)
+        End Function
+
         Friend Overrides Function GetSegments() As List(Of CurveSeg)
             Dim vs = Vertices().Cast(Of Vertex2d)().ToList()
             Dim fit = vs.Where(Function(x) x._vertexType = Vertex2dType.SplineFitVertex).ToList()
