@@ -130,6 +130,17 @@ Public Class UpdateTests
         End Function
     End Class
 
+    ' answers the folder dialog with OK and the zip file dialog with zip
+    Private Shared Function SaveZipAs(zip As String) As Func(Of Form, Boolean)
+        Return Function(d)
+                   If d.Text = "Browse For Folder" Then Harness.Press(d, "OK") : Return True
+                   If d.Text <> "Designate Zip File" Then Return False
+                   Harness.Find(d, Function(c) TypeOf c Is ComboBox AndAlso c.Text = "").Text = zip
+                   Harness.Press(d, "Save")
+                   Return True
+               End Function
+    End Function
+
     <Fact> Public Sub StartWithoutLicencePromptsThenEnds()
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.Tests.exe") & """")
         psi.UseShellExecute = False
@@ -171,13 +182,7 @@ Public Class UpdateTests
         Dim other As String = Directory.CreateDirectory(Path.Combine(Src, "other")).FullName
         File.WriteAllText(Path.Combine(other, "update.dat"), "(upd)oth.txt.gz,2024-05-01,10:00:00,9" & vbCrLf)
         Dim zip As String = Path.Combine(Src, "out.zip")
-        Harness.Answer = Function(d)
-                             If d.Text = "Browse For Folder" Then Harness.Press(d, "OK") : Return True
-                             If d.Text <> "Designate Zip File" Then Return False
-                             Harness.Find(d, Function(c) TypeOf c Is ComboBox AndAlso c.Text = "").Text = zip
-                             Harness.Press(d, "Save")
-                             Return True
-                         End Function
+        Harness.Answer = SaveZipAs(zip)
         Using web As HttpListener = Serve(0)
             Run(Sub(f)
                     Dim loc As TextBox = Ctl(Of TextBox)(f, "SrcLoc")
@@ -217,12 +222,7 @@ Public Class UpdateTests
     <Fact> Public Sub AFailedWebDownloadIsLeftOutOfTheZip()
         Offer("new.txt") : Offer("lost.txt", missing:=True)
         Dim zip As String = Path.Combine(Src, "out.zip")
-        Harness.Answer = Function(d)
-                             If d.Text <> "Designate Zip File" Then Return False
-                             Harness.Find(d, Function(c) TypeOf c Is ComboBox AndAlso c.Text = "").Text = zip
-                             Harness.Press(d, "Save")
-                             Return True
-                         End Function
+        Harness.Answer = SaveZipAs(zip)
         Using web As HttpListener = Serve(0)
             Run(Sub(f) Click(f, "GetZip"))
         End Using
