@@ -18,7 +18,7 @@ Public Class ImgEditorObj : Implements IDisposable
     Private _GraSys As Graphics
     Private _GraPen As Pen
     Private _Disposed As Boolean = False
-    Private _PenCol As Color = Color.Black
+    Private _PenCol As Color
     Private _PenWid As Single = 1.0F
     Private ValFilTyp As New List(Of String)({".BMP", ".GIF", ".JPG", ".PNG", ".TIF"})
     Private _ValImg As Boolean = False
@@ -288,13 +288,13 @@ Public Class ImgEditorObj : Implements IDisposable
             _GraSys = Graphics.FromImage(_WrkBmp)
             _GraSys.SmoothingMode = SmoothingMode.AntiAlias
             _GraSys.TextRenderingHint = TextRenderingHint.AntiAlias
+            _PenCol = Color.Black
             _GraPen = New Pen(_PenCol, _PenWid)
             SrcBmp.Dispose()
             ' These are pixels per drawing unit. A 1000 px high image placed 50 units tall gives
             ' 20.
             _HgtFac = _ImgDef.Size.Y / _ImgRef.Height
             _WidFac = _ImgDef.Size.X / _ImgRef.Width
-            _PenCol = Color.Black
             _ValImg = True
         End If
     End Sub
